@@ -35,7 +35,7 @@ Public MustInherit Class registro
     Protected Overridable Function f_str_tabla() As String
         Dim l_str As String = Me.GetType.Name
         Dim l_int As Integer = l_str.IndexOf("_", l_str.IndexOf("_") + 1)
-        Return IIf(l_int > 0, l_str.Substring(0, l_int) & "." & l_str.Substring(l_int + 1), l_str)
+        Return If(l_int > 0, l_str.Substring(0, l_int) & "." & l_str.Substring(l_int + 1), l_str)
     End Function
 
     Private Shared Function f_str_columna(ByVal p_prp As PropertyInfo) As String
@@ -50,6 +50,11 @@ Public MustInherit Class registro
         Return l_lst
     End Function
 
+    ''' <summary>The value to write: a text never set is written as "" (the properties of a loaded row are set after the base constructor, so they carry no initial values).</summary>
+    Private Function f_obj_valor(ByVal p_prp As PropertyInfo) As Object
+        Return If(p_prp.PropertyType Is GetType(String), If(CStr(p_prp.GetValue(Me)), ""), p_prp.GetValue(Me))
+    End Function
+
     Public Function f_strInsertar(ByVal p_str_licencia As String, ByVal p_str_empresa As String, ByVal p_obj_transaccion As Object) As String
         Try
             Dim l_dcc As DataColumnCollection = f_dtt_ejecutar("SELECT * FROM [" & f_str_tabla() & "] WHERE 0").Columns
@@ -58,7 +63,7 @@ Public MustInherit Class registro
                 If l_prp.Name <> "a_int_id" Then
                     l_str_columnas &= ",[" & f_str_columna(l_prp) & "]"
                     l_str_valores &= ",@p" & l_lst_valores.Count
-                    l_lst_valores.Add(l_prp.GetValue(Me))
+                    l_lst_valores.Add(f_obj_valor(l_prp))
                 End If
             Next
             If l_dcc.Contains("eid") Then
@@ -79,7 +84,7 @@ Public MustInherit Class registro
             For Each l_prp As PropertyInfo In f_lst_propiedades(f_dtt_ejecutar("SELECT * FROM [" & f_str_tabla() & "] WHERE 0").Columns)
                 If l_prp.Name <> "a_int_id" Then
                     l_str_columnas &= ",[" & f_str_columna(l_prp) & "]=@p" & l_lst_valores.Count
-                    l_lst_valores.Add(l_prp.GetValue(Me))
+                    l_lst_valores.Add(f_obj_valor(l_prp))
                 End If
             Next
             f_dtt_ejecutar("UPDATE [" & f_str_tabla() & "] SET " & l_str_columnas.Substring(1) & " WHERE id=@p0", l_lst_valores.ToArray)
@@ -120,8 +125,8 @@ Public MustInherit Class registro
                 For l_int As Integer = 0 To p_obj_valores.Length - 1
                     l_cmd.Parameters.AddWithValue("@p" & l_int, p_obj_valores(l_int))
                 Next
-                Using l_rdr As SqliteDataReader = l_cmd.ExecuteReader()
-                    l_dtt.Load(l_rdr)
+                Using l_dap As New SqliteDataAdapter(l_cmd)
+                    l_dap.Fill(l_dtt)
                 End Using
             End Using
         End SyncLock
@@ -131,7 +136,7 @@ Public MustInherit Class registro
     ''' <summary>SELECT campos (all when empty) FROM the table's view WHERE filtro, of the company when given and the table has one, ORDER BY orden.</summary>
     Public Shared Function f_dtt_consultar(ByVal p_str_tabla As String, ByVal p_str_filtro As String, ByVal p_str_orden As String, ByVal p_str_campos As String, ByVal p_str_empresa As String) As DataTable
         Dim l_str_vista As String = "view_" & p_str_tabla.Replace(".", "_")
-        Dim l_str_sql As String = "SELECT " & IIf(p_str_campos = "", "*", p_str_campos) & " FROM [" & l_str_vista & "] WHERE (" & IIf(p_str_filtro = "", "1=1", p_str_filtro) & ")"
+        Dim l_str_sql As String = "SELECT " & If(p_str_campos = "", "*", p_str_campos) & " FROM [" & l_str_vista & "] WHERE (" & If(p_str_filtro = "", "1=1", p_str_filtro) & ")"
         If p_str_empresa <> "" AndAlso f_bol_tieneColumna(l_str_vista, "eid") Then l_str_sql &= " AND eid = @p0"
         If p_str_orden <> "" Then l_str_sql &= " ORDER BY " & p_str_orden
         Dim l_dtt As DataTable = f_dtt_ejecutar(l_str_sql, p_str_empresa)
@@ -155,10 +160,10 @@ End Class
 Public Class doc_documento : Inherits registro
     Public Property a_int_id_estadoTipoDocumento As Integer
     Public Property a_int_id_subtipoDocumento As Integer
-    Public Property a_str_prefijo As String = ""
+    Public Property a_str_prefijo As String
     Public Property a_int_documento_numero As Integer
-    Public Property a_str_documento As String = ""
-    Public Property a_dat_fecha_fh As DateTime = Now
+    Public Property a_str_documento As String
+    Public Property a_dat_fecha_fh As DateTime
     Public Property a_dat_fechaCierre_ff As DateTime
     Public Sub New(ByVal p_int_usuario As Integer)
         MyBase.New(p_int_usuario)
@@ -288,7 +293,7 @@ Public Class doc_documentoAtributo : Inherits registro
     Public Property a_int_id_atributo As Integer
     Public Property a_int_id_documento As Integer
     Public Property a_int_id_opcionAtributo As Integer
-    Public Property a_str_documentoAtributo As String = ""
+    Public Property a_str_documentoAtributo As String
     Public Sub New(ByVal p_int_usuario As Integer)
         MyBase.New(p_int_usuario)
     End Sub
@@ -305,7 +310,7 @@ Public Class equ_equipoAtributo : Inherits registro
     Public Property a_int_id_atributo As Integer
     Public Property a_int_id_equipo As Integer
     Public Property a_int_id_opcionAtributo As Integer
-    Public Property a_str_equipoAtributo As String = ""
+    Public Property a_str_equipoAtributo As String
     Public Sub New(ByVal p_int_usuario As Integer)
         MyBase.New(p_int_usuario)
     End Sub
@@ -326,7 +331,7 @@ End Class
 
 <Serializable>
 Public Class equ_equipo : Inherits registro
-    Public Property a_str_equipo As String = ""
+    Public Property a_str_equipo As String
     Public Sub New(ByVal p_int_usuario As Integer)
         MyBase.New(p_int_usuario)
     End Sub
@@ -340,7 +345,7 @@ End Class
 
 <Serializable>
 Public Class gen_config : Inherits registro
-    Public Property a_str_valor As String = ""
+    Public Property a_str_valor As String
     Public Sub New(ByVal p_int_usuario As Integer)
         MyBase.New(p_int_usuario)
     End Sub

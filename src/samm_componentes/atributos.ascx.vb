@@ -510,7 +510,8 @@ Partial Class controles_general_atributos
 
         End If
         If a_int_cantidadDefecto > 0 Then
-            lbt_botonCargarTodo = grvDatos.Rows(0).FindControl("bti_cargarTodo")
+            'Row 0 of the grid, taken from the table being bound: grvDatos.Rows is filled only once the binding ends
+            lbt_botonCargarTodo = p_dtr_fila.Parent.Controls(p_dtr_fila.Parent.Controls.IndexOf(p_dtr_fila) - p_dtr_fila.RowIndex).FindControl("bti_cargarTodo")
             lbt_botonCargarTodo.Visible = True
         End If
 

@@ -9,7 +9,7 @@ Public MustInherit Class busquedaAvanzada : Inherits UserControl
     Public Event Seleccionar As EventHandler
 
     Private Function f_obj(ByVal p_str As String, ByVal p_obj_defecto As Object) As Object
-        Return IIf(ViewState(p_str) Is Nothing, p_obj_defecto, ViewState(p_str))
+        Return If(ViewState(p_str) Is Nothing, p_obj_defecto, ViewState(p_str))
     End Function
 
     Public Property a_str_tabla As String
@@ -143,7 +143,7 @@ Public MustInherit Class busquedaAvanzada : Inherits UserControl
         If a_str_camposGrilla <> "" Then Return a_str_camposGrilla
         Dim l_lst As New List(Of String)
         For Each l_dtr As DataRow In columnas.f_dtt_columnas(a_str_tabla).Rows
-            If l_dtr("columna") <> "active" And l_dtr("columna") <> "eid" Then l_lst.Add(IIf(l_dtr("columna").ToString.Contains("."), "[" & l_dtr("columna") & "]", l_dtr("columna")))
+            If l_dtr("columna") <> "active" And l_dtr("columna") <> "eid" Then l_lst.Add(If(l_dtr("columna").ToString.Contains("."), "[" & l_dtr("columna") & "]", l_dtr("columna")))
         Next
         Return String.Join(", ", l_lst)
     End Function
@@ -160,7 +160,7 @@ Public MustInherit Class busquedaAvanzada : Inherits UserControl
     ''' <summary>The parent column of a recursive table; with True as ",[column]" for a field list; "" when not recursive.</summary>
     Public Function f_str_campoRecursivo(Optional ByVal p_bln_lista As Boolean = False) As String
         If Not f_bln_esRecursivo() Then Return ""
-        Return IIf(p_bln_lista, ",[id_" & f_str_campoBusqueda() & "]", "id_" & f_str_campoBusqueda())
+        Return If(p_bln_lista, ",[id_" & f_str_campoBusqueda() & "]", "id_" & f_str_campoBusqueda())
     End Function
 
     ''' <summary>The criteria rows of grd_buscar, one per search column, with the text in row p_int_posicion (1-based); joined columns (with "_") choose from a list.</summary>
@@ -171,8 +171,8 @@ Public MustInherit Class busquedaAvanzada : Inherits UserControl
         l_dtt.Columns.Add("valor")
         l_dtt.Columns.Add("lista", GetType(Boolean))
         l_dtt.Columns.Add("texto", GetType(Boolean))
-        For Each l_str As String In IIf(a_str_campo Is Nothing OrElse a_str_campo = "", m_str_columnasPrincipales, a_str_campo).Split(",")
-            l_dtt.Rows.Add(l_str, samm_web.web.f_str_textoRecurso(l_str, a_str_tabla, True), IIf(l_dtt.Rows.Count = p_int_posicion - 1, p_str_texto, ""), l_str.Contains("_"), Not l_str.Contains("_"))
+        For Each l_str As String In If(a_str_campo Is Nothing OrElse a_str_campo = "", m_str_columnasPrincipales, a_str_campo).Split(",")
+            l_dtt.Rows.Add(l_str, samm_web.web.f_str_textoRecurso(l_str, a_str_tabla, True), If(l_dtt.Rows.Count = p_int_posicion - 1, p_str_texto, ""), l_str.Contains("_"), Not l_str.Contains("_"))
         Next
         Return l_dtt
     End Function
@@ -227,12 +227,12 @@ Public Class fechaAvanzada : Inherits UserControl
 
     Public Property FechaSeleccionada As Object
         Get
-            Return Trim(txt_fecha.Text & " " & IIf(txt_hora.Text = "", "00:00", txt_hora.Text))
+            Return Trim(txt_fecha.Text & " " & If(txt_hora.Text = "", "00:00", txt_hora.Text))
         End Get
         Set(ByVal value As Object)
             Dim l_dat As DateTime = CDate(value)
-            txt_fecha.Text = IIf(l_dat <= New DateTime(1900, 1, 1), "", l_dat.ToString("dd/MM/yyyy"))
-            txt_hora.Text = IIf(txt_fecha.Text = "", "", l_dat.ToString("HH:mm"))
+            txt_fecha.Text = If(l_dat <= New DateTime(1900, 1, 1), "", l_dat.ToString("dd/MM/yyyy"))
+            txt_hora.Text = If(txt_fecha.Text = "", "", l_dat.ToString("HH:mm"))
         End Set
     End Property
 End Class
@@ -261,7 +261,7 @@ Public Class controles_grilla : Inherits UserControl
     End Property
     Public Property a_int_valorSeleccionado As Integer
         Get
-            Return IIf(ViewState("a_int_valorSeleccionado") Is Nothing, 0, ViewState("a_int_valorSeleccionado"))
+            Return If(ViewState("a_int_valorSeleccionado") Is Nothing, 0, ViewState("a_int_valorSeleccionado"))
         End Get
         Set(ByVal value As Integer)
             ViewState("a_int_valorSeleccionado") = value
@@ -327,7 +327,7 @@ Public Class controles_doc_doc_estados : Inherits UserControl
         Dim l_doc As New capadatos.samm_datos.doc_documento(a_int_idDocumento, -1)
         Dim l_lst As New List(Of String)
         For Each l_dtr As DataRow In capadatos.samm_datos.registro.f_dtt_ejecutar("SELECT e.id, e.estadoTipoDocumento FROM doc_estadoTipoDocumento e JOIN doc_subtipoDocumento s ON s.id_tipoDocumento = e.id_tipoDocumento WHERE s.id = @p0 AND e.active = 1 ORDER BY e.orden", l_doc.a_int_id_subtipoDocumento).Rows
-            l_lst.Add("<span class=""" & IIf(l_dtr("id") = l_doc.a_int_id_estadoTipoDocumento, "estadoActual", "estado") & """>" & System.Web.HttpUtility.HtmlEncode(l_dtr("estadoTipoDocumento")) & "</span>")
+            l_lst.Add("<span class=""" & If(l_dtr("id") = l_doc.a_int_id_estadoTipoDocumento, "estadoActual", "estado") & """>" & System.Web.HttpUtility.HtmlEncode(l_dtr("estadoTipoDocumento")) & "</span>")
         Next
         lit_estados.Text = String.Join(" &gt; ", l_lst)
     End Sub

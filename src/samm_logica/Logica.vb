@@ -37,14 +37,14 @@ End Enum
 Public Class Aplicacion
     ''' <summary>The active rows of the table that the filter finds.</summary>
     Public Shared Function f_dtt_datosXtabla(ByVal p_str_tabla As String, ByVal p_str_filtro As String, ByVal p_str_campos As String, ByVal p_str_empresa As String) As DataTable
-        Return registro.f_dtt_consultar(p_str_tabla, IIf(p_str_filtro = "", "", "(" & p_str_filtro & ") AND ") & "active = 1", "", p_str_campos, p_str_empresa)
+        Return registro.f_dtt_consultar(p_str_tabla, If(p_str_filtro = "", "", "(" & p_str_filtro & ") AND ") & "active = 1", "", p_str_campos, p_str_empresa)
     End Function
 
     ''' <summary>The value of a row whatever the filter; esModificado tells a row that is still active (modified) from a deleted one.</summary>
     Public Shared Function f_str_campoxRegistro(ByVal p_int_id As Integer, ByVal p_str_tabla As String, ByVal p_str_campo As String, Optional ByRef p_bol_esModificado As Boolean = False) As String
         Dim l_dtt As DataTable = registro.f_dtt_ejecutar("SELECT [" & p_str_campo & "], active FROM [view_" & p_str_tabla.Replace(".", "_") & "] WHERE id = @p0", p_int_id)
         p_bol_esModificado = l_dtt.Rows.Count > 0 AndAlso CBool(l_dtt.Rows(0)("active"))
-        Return IIf(l_dtt.Rows.Count > 0, l_dtt.Rows(0)(0).ToString, "")
+        Return If(l_dtt.Rows.Count > 0, l_dtt.Rows(0)(0).ToString, "")
     End Function
 
     Public Shared Function f_bol_tablaMultiempresa(ByVal p_str_tabla As String) As Boolean
@@ -61,18 +61,17 @@ Public Class Aplicacion
 
     Public Shared Function f_str_parametroGeneral(ByVal p_str_config As String, ByVal p_str_modulo As String, ByVal p_str_empresa As String) As String
         Dim l_dtt As DataTable = registro.f_dtt_ejecutar("SELECT valor FROM view_gen_config WHERE config = @p0 AND modulo = @p1 AND eid = @p2", p_str_config, p_str_modulo, p_str_empresa)
-        Return IIf(l_dtt.Rows.Count > 0, l_dtt.Rows(0)(0).ToString, "")
+        Return If(l_dtt.Rows.Count > 0, l_dtt.Rows(0)(0).ToString, "")
     End Function
 End Class
 
 Public Class Equipo
     ''' <summary>The sections and, under each, the attributes with the values of the equipment or document (GROUP_CONCAT joins the ticked options of a multiple list).</summary>
     Friend Shared Function f_dtt_atributos(ByVal p_str_valores As String, ByVal p_str_llave As String, ByVal p_str_condicion As String, ByVal p_int_id As Integer, ByVal p_str_empresa As String) As DataTable
-        Return registro.f_dtt_ejecutar("SELECT NULL AS id, 0 AS id_atributo, s.seccionAtributo AS atributo, 0 AS obligatorio, '' AS valor, NULL AS valorDefecto, '' AS unidad, NULL AS id_opcionatributo, NULL AS cat_atributo_id_seccionAtributo, NULL AS cat_atributo_id_tipoAtributo, s.orden AS o1, 0 AS o2 " &
-            "FROM cat_seccionAtributo s WHERE s.id IN (SELECT a.id_seccionAtributo FROM cat_atributo a WHERE a.active = 1 AND a.eid = @p1 AND " & p_str_condicion & ") UNION ALL " &
-            "SELECT v.id, a.id, a.atributo, a.obligatorio, CASE WHEN a.id_tipoAtributo = 5 THEN IFNULL(v.opciones, '') ELSE IFNULL(v.valor, '') END, a.valorDefecto, a.unidad, v.id_opcionAtributo, a.id_seccionAtributo, a.id_tipoAtributo, s.orden, a.orden " &
-            "FROM cat_atributo a JOIN cat_seccionAtributo s ON s.id = a.id_seccionAtributo LEFT JOIN (SELECT id_atributo, MAX(id) AS id, MAX(" & p_str_valores & ") AS valor, MAX(id_opcionAtributo) AS id_opcionAtributo, GROUP_CONCAT(id_opcionAtributo, '||') AS opciones " &
-            "FROM " & p_str_valores & " WHERE active = 1 AND " & p_str_llave & " = @p0 GROUP BY id_atributo) v ON v.id_atributo = a.id WHERE a.active = 1 AND a.eid = @p1 AND " & p_str_condicion & " ORDER BY 11, 12", p_int_id, p_str_empresa)
+        Return registro.f_dtt_ejecutar("SELECT v.id, a.id AS id_atributo, a.atributo, a.obligatorio, CASE WHEN a.id_tipoAtributo = 5 THEN IFNULL(v.opciones, '') ELSE IFNULL(v.valor, '') END AS valor, a.valorDefecto, a.unidad, v.id_opcionAtributo AS id_opcionatributo, a.id_seccionAtributo AS cat_atributo_id_seccionAtributo, a.id_tipoAtributo AS cat_atributo_id_tipoAtributo, s.orden AS o1, a.orden AS o2 " &
+            "FROM cat_atributo a JOIN cat_seccionAtributo s ON s.id = a.id_seccionAtributo LEFT JOIN (SELECT id_atributo, MAX(id) AS id, MAX(" & p_str_valores.Substring(4) & ") AS valor, MAX(id_opcionAtributo) AS id_opcionAtributo, GROUP_CONCAT(id_opcionAtributo, '||') AS opciones " &
+            "FROM " & p_str_valores & " WHERE active = 1 AND " & p_str_llave & " = @p0 GROUP BY id_atributo) v ON v.id_atributo = a.id WHERE a.active = 1 AND a.eid = @p1 AND " & p_str_condicion & " UNION ALL " &
+            "SELECT NULL, 0, s.seccionAtributo, 0, '', NULL, '', NULL, NULL, NULL, s.orden, -1 FROM cat_seccionAtributo s WHERE s.id IN (SELECT a.id_seccionAtributo FROM cat_atributo a WHERE a.active = 1 AND a.eid = @p1 AND " & p_str_condicion & ") ORDER BY 11, 12", p_int_id, p_str_empresa)
     End Function
 
     Public Shared Function f_dtt_caracteristicas(ByVal p_int_idEquipo As Integer, ByVal p_str_empresa As String) As DataTable
@@ -148,7 +147,7 @@ Public Class Seguridad
     Public ReadOnly Property a_int_idPerfil As Integer
         Get
             Dim l_dtt As DataTable = registro.f_dtt_ejecutar("SELECT id_perfil FROM seg_rol WHERE id = @p0", m_str_rol)
-            Return IIf(l_dtt.Rows.Count > 0, l_dtt.Rows(0)(0), 0)
+            Return If(l_dtt.Rows.Count > 0, l_dtt.Rows(0)(0), 0)
         End Get
     End Property
 
@@ -178,7 +177,7 @@ Public Class RFI
     ''' <summary>The id of the active report with that RDLC code, 0 when there is none.</summary>
     Public Shared Function f_int_idReporteXRDL(ByVal p_str_codigo As String, ByVal p_str_empresa As String) As Integer
         Dim l_dtt As DataTable = registro.f_dtt_ejecutar("SELECT id FROM rep_reporte WHERE codigo = @p0 AND active = 1 AND eid = @p1", p_str_codigo, p_str_empresa)
-        Return IIf(l_dtt.Rows.Count > 0, l_dtt.Rows(0)(0), 0)
+        Return If(l_dtt.Rows.Count > 0, l_dtt.Rows(0)(0), 0)
     End Function
 End Class
 End Namespace
@@ -198,7 +197,7 @@ Public Class Usuario : Implements IUsuario
     ''' <summary>The filter of the branches that a client may see: those of his own client (third party).</summary>
     Public Function f_str_filtroSucursal(ByVal p_str_campo As String, ByVal p_bol_esCliente As Boolean, ByVal p_int_usuario As Integer, ByVal p_str_empresa As String, ByVal p_int_cliente As Integer) As String Implements IUsuario.f_str_filtroSucursal
         If Not p_bol_esCliente Then Return ""
-        Return "[" & p_str_campo & "] in (select id from view_ter_sucursal where id_tercero = " & CInt(p_int_cliente) & IIf(p_str_empresa = "", "", " and eid = '" & p_str_empresa.Replace("'", "''") & "'") & ")"
+        Return "[" & p_str_campo & "] in (select id from view_ter_sucursal where id_tercero = " & CInt(p_int_cliente) & If(p_str_empresa = "", "", " and eid = '" & p_str_empresa.Replace("'", "''") & "'") & ")"
     End Function
 End Class
 End Namespace

@@ -50,7 +50,7 @@ Public Module web
     ''' <summary>The caption of a column in res_metadata; "" hides it. Without a caption: the column's name when p_bln_nombreSinTexto, else "".</summary>
     Public Function f_str_textoRecurso(ByVal p_str_columna As String, ByVal p_str_tabla As String, ByVal p_bln_nombreSinTexto As Boolean) As String
         Dim l_obj As Object = HttpContext.GetGlobalResourceObject("res_metadata", HttpUtility.HtmlDecode(p_str_columna))
-        If l_obj Is Nothing Then Return IIf(p_bln_nombreSinTexto, p_str_columna, "")
+        If l_obj Is Nothing Then Return If(p_bln_nombreSinTexto, p_str_columna, "")
         Return CStr(l_obj)
     End Function
 
@@ -69,7 +69,7 @@ Public Module web
     ''' <summary>The user's preference, "" when unset.</summary>
     Public Function f_str_leerPreferencia(ByVal p_str_nombre As String) As String
         Dim l_dtt As DataTable = registro.f_dtt_ejecutar("SELECT valor FROM gen_preferencia WHERE id_usuario = @p0 AND preferencia = @p1", f_int_usuarioActual, p_str_nombre)
-        Return IIf(l_dtt.Rows.Count > 0, l_dtt.Rows(0)(0).ToString, "")
+        Return If(l_dtt.Rows.Count > 0, l_dtt.Rows(0)(0).ToString, "")
     End Function
 
     Public Function f_str_sitioWeb() As String
@@ -99,7 +99,7 @@ Public Class Ingreso
             .Item("rol") = l_dtt.Rows(0)("id_rol").ToString
             .Item("empresa") = l_dtt.Rows(0)("eid").ToString
             .Item("esCliente") = CBool(l_dtt.Rows(0)("esCliente"))
-            .Item("cliente") = CInt(IIf(IsDBNull(l_dtt.Rows(0)("id_tercero")), 0, l_dtt.Rows(0)("id_tercero")))
+            .Item("cliente") = CInt(If(IsDBNull(l_dtt.Rows(0)("id_tercero")), 0, l_dtt.Rows(0)("id_tercero")))
             .Item("tokenAPI") = Guid.NewGuid.ToString("N")
         End With
     End Sub

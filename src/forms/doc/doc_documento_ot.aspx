@@ -1,0 +1,6 @@
+<%@ Page Language="C#" AutoEventWireup="false" MasterPageFile="~/Site.master" Inherits="paginas.doc_documento_ot" %>
+<asp:Content ContentPlaceHolderID="cph" runat="server">
+  <h2>Orden de trabajo <asp:Label ID="lbl_documento" runat="server" /></h2>
+  <uc:atributos ID="atr" runat="server" />
+  <p>Acción de la barra: <asp:Label ID="lbl_accion" runat="server" /></p>
+</asp:Content>

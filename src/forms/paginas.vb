@@ -1,0 +1,87 @@
+Imports System.Web.UI.WebControls
+Imports capadatos.samm_datos
+
+Namespace paginas
+''' <summary>Example page: the attributes of the equipment ?id= (a_int_uso = 1), with the page's toolbar.</summary>
+Public Class equipo_atributos : Inherits samm_web.FormularioASPX
+    Protected WithEvents atr As samm_componentes.controles_general_atributos
+    Protected WithEvents lbl_equipo As Label
+    Protected WithEvents lbl_accion As Label
+
+    Protected ReadOnly Property barra As samm_controles.controles_barraHerramientas
+        Get
+            Return Master.FindControl("barra")
+        End Get
+    End Property
+
+    Protected Sub Page_Init(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Init
+        If IsPostBack Then barra.s_enlazar(False)
+        AddHandler barra.AccionBarra, Sub(s, a) lbl_accion.Text = CType(a, CommandEventArgs).CommandArgument
+    End Sub
+
+    Protected Sub Page_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
+        If Not IsPostBack Then
+            lbl_equipo.Text = New equ_equipo(CInt(Request.QueryString("id")), -1).a_str_equipo
+            atr.a_int_uso = 1
+            atr.a_int_idRegistro = CInt(Request.QueryString("id"))
+            atr.s_enlazar()
+            barra.a_str_parametrosLink = "nuevaOT,equipo=" & atr.a_int_idRegistro
+            barra.s_enlazar()
+        End If
+    End Sub
+End Class
+
+''' <summary>
+''' Example document page, named after its type: ?id= shows a saved work order; ?subtipo=&amp;equipo= starts a
+''' new one, stored in archivos/temp/doc_documento_ot_&lt;user&gt;.dat until atributos saves it.
+''' </summary>
+Public Class doc_documento_ot : Inherits samm_web.FormularioDocumento
+    Protected WithEvents atr As samm_componentes.controles_general_atributos
+    Protected WithEvents lbl_documento As Label
+    Protected WithEvents lbl_accion As Label
+
+    Protected ReadOnly Property barra As samm_controles.controles_barraHerramientas
+        Get
+            Return Master.FindControl("barra")
+        End Get
+    End Property
+
+    Protected Sub Page_Init(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Init
+        If IsPostBack Then barra.s_enlazar(False)
+        AddHandler barra.AccionBarra, Sub(s, a) lbl_accion.Text = CType(a, CommandEventArgs).CommandArgument
+    End Sub
+
+    Protected Sub Page_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
+        If IsPostBack Then Exit Sub
+        atr.a_int_uso = 2
+        If Request.QueryString("id") <> "" Then
+            s_accionesAlCrearDocumento(0, CInt(Request.QueryString("id")), Nothing)
+        Else
+            Dim l_doc As New capadatos.samm_datos.doc_documento_ot(samm_web.web.f_int_usuarioActual)
+            Dim l_dtr As DataRow = registro.f_dtt_ejecutar("SELECT s.id, s.prefijo, (SELECT MIN(e.id) FROM doc_estadoTipoDocumento e WHERE e.id_tipoDocumento = s.id_tipoDocumento) AS estado, (SELECT IFNULL(MAX(d.documento_numero), 0) + 1 FROM doc_documento d WHERE d.prefijo = s.prefijo) AS numero FROM doc_subtipoDocumento s WHERE s.id = @p0", CInt(Request.QueryString("subtipo"))).Rows(0)
+            l_doc.a_int_id_subtipoDocumento = l_dtr("id")
+            l_doc.a_str_prefijo = l_dtr("prefijo")
+            l_doc.a_int_id_estadoTipoDocumento = l_dtr("estado")
+            l_doc.a_int_documento_numero = l_dtr("numero")
+            l_doc.a_int_id_equipo = CInt(Request.QueryString("equipo"))
+            l_doc.a_str_documento = Request.QueryString("documento")
+            l_doc.a_dat_fecha_fh = Now
+            Call New samm_web.Serializador().s_serializar(Server.MapPath("../../archivos/temp/doc_documento_ot_" & samm_web.web.f_int_usuarioActual & ".dat"), l_doc)
+            lbl_documento.Text = "(nueva)"
+            atr.s_enlazar()
+            barra.s_enlazar()
+        End If
+    End Sub
+
+    ''' <summary>The page follows the saved document: its number in the title, its attributes and its toolbar.</summary>
+    Public Overrides Sub s_accionesAlCrearDocumento(ByVal p_int_accion As Integer, ByVal p_int_idDocumento As Integer, ByVal p_obj_datos As Object)
+        Dim l_doc As New capadatos.samm_datos.doc_documento_ot(p_int_idDocumento, -1)
+        lbl_documento.Text = l_doc.a_str_prefijo & "-" & l_doc.a_int_documento_numero & " " & l_doc.a_str_documento
+        atr.a_int_idRegistro = p_int_idDocumento
+        If p_int_accion = 0 And Not IsPostBack Then atr.s_enlazar()
+        barra.a_int_idDocumento = p_int_idDocumento
+        barra.a_str_parametrosLink = "archivos,id=" & p_int_idDocumento & "|genFac,id=" & p_int_idDocumento & "|atributosDocumento,id=" & p_int_idDocumento & "|equipo,id=" & l_doc.a_int_id_equipo
+        barra.s_enlazar()
+    End Sub
+End Class
+End Namespace
