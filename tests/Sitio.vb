@@ -124,6 +124,13 @@ Public Class Navegador
         Return Regex.Match(Html, "<(\w+)[^>]*id=""[^""]*" & Regex.Escape(p_fin) & """[^>]*>(.*?</\1>)?", RegexOptions.Singleline).Value
     End Function
 
+    ''' <summary>The name prefix of the grid row whose title (lbl_tituloSeccion) is the given text, e.g. "ctl00$cph$atr$grvDatos$ctl02$".</summary>
+    Public Function Fila(ByVal p_titulo As String) As String
+        Dim l_m = Regex.Match(Html, "id=""(\w+)_lbl_tituloSeccion""[^>]*>(&nbsp;)*" & Regex.Escape(p_titulo) & "<")
+        Assert.True(l_m.Success, "No hay fila " & p_titulo)
+        Return l_m.Groups(1).Value.Replace("_", "$") & "$"
+    End Function
+
     Public Shared Function Atributo(ByVal p_etiqueta As String, ByVal p_nombre As String) As String
         Dim l_m = Regex.Match(p_etiqueta, "\s" & p_nombre & "=""([^""]*)""")
         Return If(l_m.Success, WebUtility.HtmlDecode(l_m.Groups(1).Value), Nothing)

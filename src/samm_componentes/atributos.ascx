@@ -5,7 +5,7 @@
 <asp:GridView ID="grvDatos" runat="server" AutoGenerateColumns="false" ShowHeader="false" CssClass="atributos">
   <Columns>
     <asp:TemplateField><ItemTemplate>
-      <asp:Label ID="lbl_tituloSeccion" runat="server" Text='<%# Eval("atributo") %>' />
+      <asp:Label ID="lbl_tituloSeccion" runat="server" Text='<%# Eval("titulo") %>' />
       <asp:Label ID="lbl_tipoAtributo" runat="server" Text='<%# Eval("cat_atributo_id_tipoAtributo") %>' style="display:none" />
       <asp:Label ID="lbl_id" runat="server" Text='<%# Eval("id") %>' style="display:none" />
       <asp:Label ID="lblIdAtributo" runat="server" style="display:none" />

@@ -722,7 +722,7 @@ Partial Class controles_general_atributos
         Else
             leqa_datoActual = New capadatos.samm_datos.equ_equipoAtributo(web.f_int_usuarioActual)
         End If
-        Dim ls_valorViejo As String = leqa_datoActual.a_str_equipoAtributo
+        Dim ls_valorViejo As String = leqa_datoActual.a_str_equipoAtributo & "|" & leqa_datoActual.a_int_id_opcionAtributo
         leqa_datoActual.a_int_id_equipo = Me.a_int_idRegistro
         leqa_datoActual.a_int_id_atributo = CInt(llbl_idAtributo.Text)
         'Capturar el valor a guardar segun el tipo del dato
@@ -773,7 +773,7 @@ Partial Class controles_general_atributos
 
             End If
         Else
-            If ls_valorViejo <> leqa_datoActual.a_str_equipoAtributo And 5 <> CInt(llbl_tipoDato.Text) Then
+            If ls_valorViejo <> leqa_datoActual.a_str_equipoAtributo & "|" & leqa_datoActual.a_int_id_opcionAtributo And 5 <> CInt(llbl_tipoDato.Text) Then
                 ls_consulta = leqa_datoActual.f_strActualizar(Nothing)
             End If
         End If

@@ -150,6 +150,19 @@ Public Class FormularioASPX : Inherits Page
         End If
         MyBase.OnPreInit(e)
     End Sub
+
+    ''' <summary>Mono's writer indents inside a textarea too, which would add tabs to the text on every postback: this one writes no indentation.</summary>
+    Protected Overrides Function CreateHtmlTextWriter(ByVal p_wrt As IO.TextWriter) As HtmlTextWriter
+        Return New EscritorSinSangria(p_wrt)
+    End Function
+
+    Private Class EscritorSinSangria : Inherits HtmlTextWriter
+        Public Sub New(ByVal p_wrt As IO.TextWriter)
+            MyBase.New(p_wrt)
+        End Sub
+        Protected Overrides Sub OutputTabs()
+        End Sub
+    End Class
 End Class
 
 Public MustInherit Class FormularioDocumento : Inherits FormularioASPX
