@@ -119,3 +119,7 @@ CREATE VIEW view_ter_sucursal AS SELECT * FROM ter_sucursal;
 CREATE VIEW view_gui_funcionalidad AS SELECT * FROM gui_funcionalidad;
 CREATE VIEW view_rep_reporte_categoria AS SELECT * FROM rep_reporte_categoria;
 CREATE VIEW view_gen_archivo AS SELECT * FROM gen_archivo;
+CREATE TABLE doc_prefijo (id INTEGER PRIMARY KEY, prefijo TEXT NOT NULL, active BOOLEAN NOT NULL DEFAULT 1, eid TEXT NOT NULL DEFAULT '01');
+INSERT INTO doc_prefijo (id, prefijo) VALUES (1, 'OTC'), (2, 'OTP'), (3, 'FAC');
+CREATE VIEW view_doc_prefijo AS SELECT * FROM doc_prefijo;
+CREATE VIEW view_seg_usuario AS SELECT * FROM seg_usuario;

@@ -85,3 +85,58 @@ Public Class doc_documento_ot : Inherits samm_web.FormularioDocumento
     End Sub
 End Class
 End Namespace
+
+Namespace paginas
+''' <summary>Example page of the searches: each control's label shows what its Seleccionar delivered.</summary>
+Public Class buscar : Inherits samm_web.FormularioASPX
+    Protected WithEvents bus_zona, bus_zonaOpcional, bus_equipo, bus_ubicacion, bus_modelo, bus_prioridad, bus_prefijo, bus_solicitante As samm_controles.controles_busquedaAvanzada
+    Protected WithEvents lbl_zona, lbl_zonaOpcional, lbl_equipo, lbl_ubicacion, lbl_modelo, lbl_prioridad As Label
+    Protected WithEvents txt_fechaLimite, txt_horaLimite, txt_prefijo, txt_solicitante As TextBox
+    Protected WithEvents btn_familias, btn_limpiar As Button
+
+    Protected Sub Page_Init(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Init
+        bus_zona.a_bln_obligatorio = True
+        bus_zonaOpcional.a_str_filtros = "nivel <= 2"
+        For Each l_bus As samm_controles.controles_busquedaAvanzada In {bus_zona, bus_zonaOpcional, bus_prioridad, bus_modelo}
+            l_bus.a_bol_postBack = True
+        Next
+        For Each l_par In {Tuple.Create(bus_zona, lbl_zona), Tuple.Create(bus_zonaOpcional, lbl_zonaOpcional), Tuple.Create(bus_equipo, lbl_equipo), Tuple.Create(bus_ubicacion, lbl_ubicacion), Tuple.Create(bus_modelo, lbl_modelo), Tuple.Create(bus_prioridad, lbl_prioridad)}
+            Dim l_bus = l_par.Item1, l_lbl = l_par.Item2
+            AddHandler l_bus.Seleccionar, Sub(s, a) l_lbl.Text = "Seleccionar: " & l_bus.ValorSeleccionado & " " & l_bus.TextoSeleccionado
+        Next
+    End Sub
+
+    Protected Sub Page_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
+        If Not IsPostBack Then
+            bus_zonaOpcional.a_bln_habilitaEdicion = True
+            bus_zonaOpcional.a_bln_mostrarNuevoConDrop = True
+            bus_zonaOpcional.textoBocadillo = "Zona donde está el equipo"
+            bus_equipo.a_bln_habilitaEdicion = True
+            bus_equipo.a_str_parametros = "origen=buscar"
+            'A stored selection and a disabled search: ?zona=, ?equipo=, ?deshabilitar=1 (a caption instead of the search, ?texto=, below)
+            If Request.QueryString("zona") <> "" Then bus_zonaOpcional.ValorSeleccionado = CInt(Request.QueryString("zona"))
+            If Request.QueryString("equipo") <> "" Then bus_equipo.ValorSeleccionado = CInt(Request.QueryString("equipo"))
+            bus_zona.a_bol_deshabilitar = Request.QueryString("deshabilitar") = "1"
+        End If
+    End Sub
+
+    ''' <summary>The helpers need the dropdown bound in this request, which each control does in its own Load.</summary>
+    Protected Sub Page_LoadComplete(ByVal sender As Object, ByVal e As EventArgs) Handles Me.LoadComplete
+        If Not IsPostBack Then
+            If Request.QueryString("texto") <> "" Then bus_zona.a_str_texto = Request.QueryString("texto")
+            bus_prefijo.a_str_clientIDTxtPrefijo = txt_prefijo.ClientID
+            bus_solicitante.a_str_cargarDatosSolicitante = "1"
+            bus_prioridad.a_str_clientIDTxtFechaLimite = txt_fechaLimite.ClientID
+            bus_prioridad.a_str_clientIDTxtHoraLimite = txt_horaLimite.ClientID
+        End If
+    End Sub
+
+    Protected Sub btn_limpiar_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btn_limpiar.Click
+        bus_zonaOpcional.s_limpiar()
+    End Sub
+
+    Protected Sub btn_familias_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btn_familias.Click
+        bus_modelo.s_arbolFamilia()
+    End Sub
+End Class
+End Namespace

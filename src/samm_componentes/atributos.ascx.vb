@@ -167,7 +167,7 @@ Partial Class controles_general_atributos
                     leqa_atributo.a_str_equipoAtributo = p_txt_observaciones.Text
                     lbl_mensaje.Text &= leqa_atributo.f_strInsertar(web.f_str_licencia(True), samm_web.web.f_str_empresaActual("equ_equipo"), Nothing)
                 Else
-                    Dim ldtt_equAtributo As Data.DataTable = capadatos.samm_datos.equ_equipoAtributo.f_dttequ_equipoAtributos("id_equipo= " & Me.a_int_idRegistro & " AND active = 1 and id_atributo=" & p_int_idAtributo & "and id_opcionAtributo=" & CInt(litm_opcion.Value) & "", "id_opcionAtributo", "id, equipoAtributo", web.f_str_empresaActual("equ_equipo"))
+                    Dim ldtt_equAtributo As Data.DataTable = capadatos.samm_datos.equ_equipoAtributo.f_dttequ_equipoAtributos("id_equipo= " & Me.a_int_idRegistro & " AND active = 1 and id_atributo=" & p_int_idAtributo & " and id_opcionAtributo=" & CInt(litm_opcion.Value) & "", "id_opcionAtributo", "id, equipoAtributo", web.f_str_empresaActual("equ_equipo"))
                     leqa_atributo = New capadatos.samm_datos.equ_equipoAtributo(CInt(ldtt_equAtributo.Rows(0)("id")), CInt(web.f_int_usuarioActual))
                     leqa_atributo.a_str_equipoAtributo = p_txt_observaciones.Text
                     lbl_mensaje.Text &= leqa_atributo.f_strActualizar(Nothing)

@@ -1,4 +1,5 @@
 <%@ Control Language="C#" AutoEventWireup="false" Inherits="samm_controles.controles_busquedaAvanzada" %>
+<%@ Register TagPrefix="uc" TagName="grilla" Src="grilla.ascx" %>
 <asp:Panel ID="pnl_control" runat="server" CssClass="busquedaAvanzada">
   <asp:Label ID="lbl" runat="server" Visible="false" CssClass="lbl_texto" />
   <asp:DropDownList ID="drpListado" runat="server" />

@@ -17,7 +17,18 @@ Public Class controles_busquedaAvanzada : Inherits busquedaAvanzada
     ''' </summary>
     Dim m_bol_arbolFamilia As Integer = 0
     Dim m_str_modelo As String = ""
-    Dim m_bol_tipoArbol As Boolean = False
+    ''' <summary>
+    ''' True while the tree shows the record hierarchy. Kept in view state, so nodes expanded on later postbacks
+    ''' still populate from the records.
+    ''' </summary>
+    Private Property m_bol_tipoArbol As Boolean
+        Get
+            Return CBool(ViewState("m_bol_tipoArbol"))
+        End Get
+        Set(ByVal value As Boolean)
+            ViewState("m_bol_tipoArbol") = value
+        End Set
+    End Property
 
 #Region "Propiedades"
     Public Property a_bol_ocultarBtnBusqAvan() As Boolean
@@ -1592,6 +1603,7 @@ Public Class controles_busquedaAvanzada : Inherits busquedaAvanzada
     ''' clicking it a second time raises no new selection.
     ''' </summary>
     Protected Sub trv_SelectedNodeChanged(sender As Object, e As EventArgs) Handles trv.SelectedNodeChanged
+        If Me.trv.SelectedNode Is Nothing Then Exit Sub
         s_hablilitarNodos(Me.trv.Nodes)
         Me.trv.SelectedNode.SelectAction = TreeNodeSelectAction.None
 
@@ -1599,8 +1611,8 @@ Public Class controles_busquedaAvanzada : Inherits busquedaAvanzada
     End Sub
     ''' <summary>
     ''' m_bol_tipoArbol picks the record hierarchy. Otherwise m_bol_arbolFamilia picks the family
-    ''' tree level: 1 loads sub-families and 2 loads equipment models. These are plain fields, so
-    ''' they start at their defaults on every request.
+    ''' tree level: 1 loads sub-families and 2 loads equipment models. The family fields are plain
+    ''' fields, so they start at their defaults on every request.
     ''' </summary>
     Protected Sub s_enlazarNodo(sender As Object, e As TreeNodeEventArgs) Handles trv.TreeNodePopulate
         If m_bol_tipoArbol Then
@@ -1627,6 +1639,9 @@ Public Class controles_busquedaAvanzada : Inherits busquedaAvanzada
     End Sub
     Private Sub s_crearArbol(ByVal p_int_valorNodo As Integer)
         Me.m_bol_tipoArbol = True
+        ' Mono's Nodes.Clear keeps the selected node, whose path is no longer in the tree; clearing it raises
+        ' SelectedNodeChanged, which then finds no node.
+        If Me.trv.SelectedNode IsNot Nothing Then Me.trv.SelectedNode.Selected = False
         Me.trv.Nodes.Clear()
 
         If Me.trv.Nodes.Count = 0 Then

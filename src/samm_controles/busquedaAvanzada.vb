@@ -157,10 +157,10 @@ Public MustInherit Class busquedaAvanzada : Inherits UserControl
         Return columnas.f_dtt_columnas(a_str_tabla).Select("columna = 'id_" & f_str_campoBusqueda().Replace("'", "''") & "'").Length > 0
     End Function
 
-    ''' <summary>The parent column of a recursive table; with True as ",[column]" for a field list; "" when not recursive.</summary>
+    ''' <summary>The parent column of a recursive table; with True as ",[column]" for a field list, followed by the level column where the table has one (gen_zona's hierarchy starts at a level); "" when not recursive.</summary>
     Public Function f_str_campoRecursivo(Optional ByVal p_bln_lista As Boolean = False) As String
         If Not f_bln_esRecursivo() Then Return ""
-        Return If(p_bln_lista, ",[id_" & f_str_campoBusqueda() & "]", "id_" & f_str_campoBusqueda())
+        Return If(p_bln_lista, ",[id_" & f_str_campoBusqueda() & "]" & If(registro.f_bol_tieneColumna("view_" & a_str_tabla.Replace(".", "_"), "nivel"), ",[nivel]", ""), "id_" & f_str_campoBusqueda())
     End Function
 
     ''' <summary>The criteria rows of grd_buscar, one per search column, with the text in row p_int_posicion (1-based); joined columns (with "_") choose from a list.</summary>
