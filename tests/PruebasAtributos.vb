@@ -24,10 +24,10 @@ Public Class PruebasAtributos
         Assert.Equal("1", l_campos(l_color & "drpValor"))
         Assert.Equal("10/02/2023", l_campos(l_nav.Fila("Fecha de compra") & "fecValor$txt_fecha"))
         Assert.Equal("Equipo nuevo", l_campos(l_obs & "txlValor"))
-        Assert.Equal({"4", "5"}, l_campos.Where(Function(c) c.Key.StartsWith(l_accesorios & "chbValores")).Select(Function(c) c.Value))
+        Assert.Equal({"0", "1"}, l_campos.Where(Function(c) c.Key.StartsWith(l_accesorios & "chbValores$")).Select(Function(c) c.Key.Substring(c.Key.Length - 1)))
         Assert.Contains("CargarDatos(", l_nav.Html)
         Assert.Empty(Navegador.Texto(l_nav.Elemento("lbl_MensajeObli")).Trim)
-        l_nav.Pulsar(ACEPTAR, l_potencia & "txtValorNumerico", "30", l_color & "drpValor", "2", l_accesorios & "chbValores$1", Nothing, l_accesorios & "chbValores$2", "6", l_nav.Fila("Lote") & "drpValor", "9", l_obs & "txlValor", "Revisado")
+        l_nav.Pulsar(ACEPTAR, l_potencia & "txtValorNumerico", "30", l_color & "drpValor", "2", l_accesorios & "chbValores$1", Nothing, l_accesorios & "chbValores$2", "on", l_nav.Fila("Lote") & "drpValor", "9", l_obs & "txlValor", "Revisado")
         Assert.Equal("30", Valor("select equipoAtributo from equ_equipoAtributo where id_equipo = 1 and id_atributo = 4 and active = 1"))
         Assert.Equal("2", Valor("select id_opcionAtributo from equ_equipoAtributo where id_equipo = 1 and id_atributo = 2 and active = 1"))
         Assert.Equal("Revisado", Valor("select equipoAtributo from equ_equipoAtributo where id_equipo = 1 and id_atributo = 6"))
@@ -42,9 +42,9 @@ Public Class PruebasAtributos
         Dim l_nav As New Navegador(m_sitio)
         l_nav.Abrir("/forms/equ/equipo_atributos.aspx?id=2")
         Assert.Contains("Hay campos obligatorios sin valor", Navegador.Texto(l_nav.Elemento("lbl_MensajeObli")))
-        Assert.DoesNotContain("aspNetDisabled", l_nav.Elemento("btiAceptar"))
+        Assert.DoesNotContain("disabled=""disabled""", l_nav.Elemento("btiAceptar"))
         l_nav.Abrir("/forms/equ/equipo_atributos.aspx?id=2&usuario=2")
-        Assert.Contains("aspNetDisabled", l_nav.Elemento("btiAceptar"))
+        Assert.Contains("disabled=""disabled""", l_nav.Elemento("btiAceptar"))
         l_nav.Pulsar(ACEPTAR, l_nav.Fila("Potencia") & "txtValorNumerico", "7")
         Assert.Equal("0", Valor("select count(*) from equ_equipoAtributo where id_equipo = 2"))
     End Sub
@@ -57,7 +57,7 @@ Public Class PruebasAtributos
         Dim l_horas = l_nav.Fila("Horas"), l_prioridad = l_nav.Fila("Prioridad del cliente"), l_trabajos = l_nav.Fila("Trabajos")
         Assert.Equal("3", l_nav.Campos()(l_horas & "txtValorNumerico"))
         Assert.Equal("11", l_nav.Campos()(l_prioridad & "drpValor"))
-        l_nav.Pulsar(ACEPTAR, l_horas & "txtValorNumerico", "8", l_prioridad & "drpValor", "12", l_trabajos & "chbValores$1", "14", l_trabajos & "txtDescList", "ajuste fino", l_nav.Fila("Fecha de visita") & "fecValor$txt_fecha", "20/12/2026")
+        l_nav.Pulsar(ACEPTAR, l_horas & "txtValorNumerico", "8", l_prioridad & "drpValor", "12", l_trabajos & "chbValores$1", "on", l_trabajos & "txtDescList", "ajuste fino", l_nav.Fila("Fecha de visita") & "fecValor$txt_fecha", "20/12/2026")
         Assert.Equal("8", Valor("select documentoAtributo from doc_documentoAtributo where id_documento = 1 and id_atributo = 13"))
         Assert.Equal("12", Valor("select id_opcionAtributo from doc_documentoAtributo where id_documento = 1 and id_atributo = 11"))
         Assert.Equal("14|ajuste fino", Valor("select id_opcionAtributo || '|' || documentoAtributo from doc_documentoAtributo where id_documento = 1 and id_atributo = 12 and active = 1"))
@@ -70,7 +70,7 @@ Public Class PruebasAtributos
     Public Sub J2_AceptarSeDeshabilitaPorEstadoOPermiso(ByVal p_ruta As String, ByVal p_motivo As String)
         Dim l_nav As New Navegador(m_sitio)
         l_nav.Abrir(p_ruta)
-        Assert.True(l_nav.Elemento("btiAceptar").Contains("aspNetDisabled"), p_motivo)
+        Assert.True(l_nav.Elemento("btiAceptar").Contains("disabled=""disabled"""), p_motivo)
     End Sub
 
     <Fact>

@@ -4,7 +4,7 @@ INSERT INTO seg_usuario (id, usuario, id_rol, esCliente, id_tercero) VALUES (1, 
 CREATE TABLE seg_rol (id INTEGER PRIMARY KEY, rol TEXT NOT NULL, id_perfil INT NOT NULL);
 INSERT INTO seg_rol VALUES (1, 'Administrador', 1), (2, 'Operador', 2), (3, 'Cliente', 2);
 CREATE TABLE seg_permiso (id INTEGER PRIMARY KEY, id_rol INT NOT NULL, tabla TEXT NOT NULL, accion TEXT NOT NULL);
-INSERT INTO seg_permiso (id_rol, tabla, accion) VALUES (1, 'equ_equipoAtributo', 'editar'), (1, 'doc_documento_ot', 'editarinfoadicional'), (1, 'gen_zona', 'editar'), (1, 'equ_equipo', 'editar'), (2, 'equ_equipo', 'ver');
+INSERT INTO seg_permiso (id_rol, tabla, accion) VALUES (1, 'equ_equipoAtributo', 'editar'), (1, 'doc_documento_ot', 'editarinfoadicional'), (1, 'gen_zona', 'editar'), (1, 'equ_equipo', 'editar'), (2, 'equ_equipo', 'ver'), (2, 'gen_zona', 'editar');
 CREATE TABLE seg_perfilPermiso (id INTEGER PRIMARY KEY, id_perfil INT NOT NULL, tabla TEXT NOT NULL, accion TEXT NOT NULL);
 INSERT INTO seg_perfilPermiso (id_perfil, tabla, accion) VALUES (1, 'doc_documento.ot', 'verValores');
 CREATE TABLE seg_permisoFuncionalidad (id INTEGER PRIMARY KEY, id_rol INT NOT NULL, id_funcionalidad INT NOT NULL);
