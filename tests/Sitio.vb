@@ -81,7 +81,7 @@ Public Class Navegador
         Dim l_dic As New Dictionary(Of String, String)
         For Each l_m As Match In Regex.Matches(Html, "<input\b[^>]*>")
             Dim l_tipo = Atributo(l_m.Value, "type"), l_nombre = Atributo(l_m.Value, "name")
-            If l_nombre Is Nothing OrElse l_m.Value.Contains("disabled=") OrElse l_tipo = "image" OrElse l_tipo = "submit" OrElse ((l_tipo = "checkbox" OrElse l_tipo = "radio") AndAlso Not l_m.Value.Contains("checked")) Then Continue For
+            If l_nombre Is Nothing OrElse l_m.Value.Contains("disabled=") OrElse l_tipo = "image" OrElse l_tipo = "submit" OrElse ((l_tipo = "checkbox" OrElse l_tipo = "radio") AndAlso Not l_m.Value.Contains("checked=""checked""")) Then Continue For
             l_dic(l_nombre) = If(Atributo(l_m.Value, "value"), If(l_tipo = "checkbox", "on", ""))
         Next
         For Each l_m As Match In Regex.Matches(Html, "<select\b[^>]*>(.*?)</select>", RegexOptions.Singleline)

@@ -93,6 +93,8 @@ Public Class buscar : Inherits samm_web.FormularioASPX
     Protected WithEvents lbl_zona, lbl_zonaOpcional, lbl_equipo, lbl_ubicacion, lbl_modelo, lbl_prioridad As Label
     Protected WithEvents txt_fechaLimite, txt_horaLimite, txt_prefijo, txt_solicitante As TextBox
     Protected WithEvents btn_familias, btn_limpiar As Button
+    Protected WithEvents bus_repuestos, bus_sucursales As samm_controles.controles_general_busquedaAvanzadaMultiple
+    Protected WithEvents lbl_repuestos, lbl_sucursales As Label
 
     Protected Sub Page_Init(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Init
         bus_zona.a_bln_obligatorio = True
@@ -103,6 +105,10 @@ Public Class buscar : Inherits samm_web.FormularioASPX
         For Each l_par In {Tuple.Create(bus_zona, lbl_zona), Tuple.Create(bus_zonaOpcional, lbl_zonaOpcional), Tuple.Create(bus_equipo, lbl_equipo), Tuple.Create(bus_ubicacion, lbl_ubicacion), Tuple.Create(bus_modelo, lbl_modelo), Tuple.Create(bus_prioridad, lbl_prioridad)}
             Dim l_bus = l_par.Item1, l_lbl = l_par.Item2
             AddHandler l_bus.Seleccionar, Sub(s, a) l_lbl.Text = "Seleccionar: " & l_bus.ValorSeleccionado & " " & l_bus.TextoSeleccionado
+        Next
+        For Each l_par In {Tuple.Create(bus_repuestos, lbl_repuestos), Tuple.Create(bus_sucursales, lbl_sucursales)}
+            Dim l_bus = l_par.Item1, l_lbl = l_par.Item2
+            AddHandler l_bus.Seleccionar, Sub(s, a) l_lbl.Text = "Seleccionar: " & l_bus.ValorSeleccionado & " | " & l_bus.TextoSeleccionado
         Next
     End Sub
 

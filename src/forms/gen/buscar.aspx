@@ -10,5 +10,7 @@
     <tr><td>Prioridad</td><td><uc:busquedaAvanzada ID="bus_prioridad" runat="server" a_str_tabla="doc_prioridadDocumento" /></td><td>Fecha límite <asp:TextBox ID="txt_fechaLimite" runat="server" Columns="10" /> <asp:TextBox ID="txt_horaLimite" runat="server" Columns="5" /> <asp:Label ID="lbl_prioridad" runat="server" /></td></tr>
     <tr><td>Prefijo</td><td><uc:busquedaAvanzada ID="bus_prefijo" runat="server" a_str_tabla="doc_prefijo" /></td><td><asp:TextBox ID="txt_prefijo" runat="server" Columns="6" /></td></tr>
     <tr><td>Solicitante</td><td><uc:busquedaAvanzada ID="bus_solicitante" runat="server" a_str_tabla="seg_usuario" /></td><td><asp:TextBox ID="txt_solicitante" runat="server" ClientIDMode="Static" /></td></tr>
+    <tr><td>Repuestos</td><td><uc:busquedaAvanzadaMultiple ID="bus_repuestos" runat="server" a_str_tabla="cat_catalogo.repuesto" /></td><td><asp:Label ID="lbl_repuestos" runat="server" /></td></tr>
+    <tr><td>Sucursales</td><td><uc:busquedaAvanzadaMultiple ID="bus_sucursales" runat="server" a_str_tabla="ter_sucursal" /></td><td><asp:Label ID="lbl_sucursales" runat="server" /></td></tr>
   </table>
 </asp:Content>
