@@ -54,6 +54,10 @@ Public Class doc_documento_ot : Inherits samm_web.FormularioDocumento
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
         If IsPostBack Then Exit Sub
         atr.a_int_uso = 2
+        'The toolbar's own switches: ?ocultar=, ?mostrar= (command names, comma separated) and ?inhabilitar=1
+        barra.a_str_ocultarBotonBarra = Request.QueryString("ocultar")
+        barra.a_str_mostrarBotonBarra = Request.QueryString("mostrar")
+        barra.a_bln_inhabilitarTodos = Request.QueryString("inhabilitar") = "1"
         If Request.QueryString("id") <> "" Then
             s_accionesAlCrearDocumento(0, CInt(Request.QueryString("id")), Nothing)
         Else

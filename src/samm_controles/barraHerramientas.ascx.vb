@@ -661,7 +661,7 @@ Public Class controles_barraHerramientas
                 Dim str_archivo As String
                 Dim dtt_bd_archivos As DataTable = capaDatos.samm_datos.gen_archivo.f_dttgen_archivos("tabla='" & p_str_nombreControl.Split(".")(0).Replace("'", "''") & "' AND idObjeto= '" & param.Split("=")(f_str_parametro(str_commando, False).Split("=").Length - 1) & "' AND " & p_str_filtro, "1", "archivo", "01")
                 For Each str_archivo In files
-                    If dtt_bd_archivos.Select("archivo = '" & str_archivo.Split("\")(str_archivo.Split("\").Length - 1).Replace("'", "''") & "'").Length > 0 Then
+                    If dtt_bd_archivos.Select("archivo = '" & str_archivo.Split(Path.DirectorySeparatorChar)(str_archivo.Split(Path.DirectorySeparatorChar).Length - 1).Replace("'", "''") & "'").Length > 0 Then
                         intValorCarpeta = intValorCarpeta + 1
                     End If
                 Next
