@@ -24,8 +24,7 @@ Public Class Sitio : Implements IDisposable
         Dim l_cliente As New HttpClient
         For l_int As Integer = 1 To 240
             Try
-                l_cliente.GetAsync(Url & "/").Result.Dispose()
-                Exit Sub
+                If l_cliente.GetAsync(Url & "/forms/gen/buscar.aspx").Result.StatusCode = HttpStatusCode.OK Then Exit Sub
             Catch
             End Try
             Threading.Thread.Sleep(500)
