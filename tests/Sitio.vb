@@ -29,6 +29,7 @@ Public Class Sitio : Implements IDisposable
             End Try
             Threading.Thread.Sleep(500)
         Next
+        m_proceso.Kill(True)
         Throw New Exception("El sitio no respondió en " & Url)
     End Sub
 

@@ -48,7 +48,7 @@ Public Class Aplicacion
     End Function
 
     Public Shared Function f_bol_tablaMultiempresa(ByVal p_str_tabla As String) As Boolean
-        Return registro.f_bol_tieneColumna(p_str_tabla.Replace(".", "_"), "eid") OrElse registro.f_bol_tieneColumna(p_str_tabla, "eid")
+        Return registro.f_bol_tieneColumna("view_" & p_str_tabla.Replace(".", "_"), "eid")
     End Function
 
     Public Shared Function f_str_version() As String

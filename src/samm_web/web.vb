@@ -1,3 +1,5 @@
+' The web helpers of the program (module web), the master page, the page bases, Serializador, and Ingreso: a
+' stand-in for the program's sign-in, which is not rebuilt here.
 Imports System.Web
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
