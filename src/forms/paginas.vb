@@ -25,7 +25,7 @@ Public Class equipo_atributos : Inherits samm_web.FormularioASPX
             atr.a_int_uso = 1
             atr.a_int_idRegistro = CInt(Request.QueryString("id"))
             atr.s_enlazar()
-            barra.a_str_parametrosLink = "nuevaOT,equipo=" & atr.a_int_idRegistro
+            barra.a_str_parametrosLink = "nuevaOT,subtipo=1&equipo=" & atr.a_int_idRegistro
             barra.s_enlazar()
         End If
     End Sub
@@ -103,7 +103,7 @@ Public Class buscar : Inherits samm_web.FormularioASPX
     Protected Sub Page_Init(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Init
         bus_zona.a_bln_obligatorio = True
         bus_zonaOpcional.a_str_filtros = "nivel <= 2"
-        For Each l_bus As samm_controles.controles_busquedaAvanzada In {bus_zona, bus_zonaOpcional, bus_prioridad, bus_modelo}
+        For Each l_bus As samm_controles.controles_busquedaAvanzada In {bus_zona, bus_zonaOpcional, bus_modelo}
             l_bus.a_bol_postBack = True
         Next
         For Each l_par In {Tuple.Create(bus_zona, lbl_zona), Tuple.Create(bus_zonaOpcional, lbl_zonaOpcional), Tuple.Create(bus_equipo, lbl_equipo), Tuple.Create(bus_ubicacion, lbl_ubicacion), Tuple.Create(bus_modelo, lbl_modelo), Tuple.Create(bus_prioridad, lbl_prioridad)}
@@ -123,7 +123,7 @@ Public Class buscar : Inherits samm_web.FormularioASPX
             bus_zonaOpcional.textoBocadillo = "Zona donde está el equipo"
             bus_equipo.a_bln_habilitaEdicion = True
             bus_equipo.a_str_parametros = "origen=buscar"
-            'A stored selection and a disabled search: ?zona=, ?equipo=, ?deshabilitar=1 (a caption instead of the search, ?texto=, below)
+            'A stored selection and a disabled search: ?zona=, ?equipo=, ?deshabilitar=1 (a caption instead of the search, ?texto=, and ?ubicacion=, below)
             If Request.QueryString("zona") <> "" Then bus_zonaOpcional.ValorSeleccionado = CInt(Request.QueryString("zona"))
             If Request.QueryString("equipo") <> "" Then bus_equipo.ValorSeleccionado = CInt(Request.QueryString("equipo"))
             bus_zona.a_bol_deshabilitar = Request.QueryString("deshabilitar") = "1"
@@ -134,6 +134,8 @@ Public Class buscar : Inherits samm_web.FormularioASPX
     Protected Sub Page_LoadComplete(ByVal sender As Object, ByVal e As EventArgs) Handles Me.LoadComplete
         If Not IsPostBack Then
             If Request.QueryString("texto") <> "" Then bus_zona.a_str_texto = Request.QueryString("texto")
+            'A stored location: its tree starts at it, the whole-tree switch off
+            If Request.QueryString("ubicacion") <> "" Then bus_ubicacion.a_bol_recursivoTodoelArbol = False : bus_ubicacion.ValorSeleccionado = CInt(Request.QueryString("ubicacion"))
             bus_prefijo.a_str_clientIDTxtPrefijo = txt_prefijo.ClientID
             bus_solicitante.a_str_cargarDatosSolicitante = "1"
             bus_prioridad.a_str_clientIDTxtFechaLimite = txt_fechaLimite.ClientID

@@ -204,7 +204,7 @@ Partial Class controles_general_atributos
                     leqa_atributo.a_str_documentoAtributo = p_txt_observaciones.Text
                     lbl_mensaje.Text &= leqa_atributo.f_strInsertar(web.f_str_licencia(True), samm_web.web.f_str_empresaActual("[doc_documento.cotizacion]"), Nothing)
                 Else
-                    Dim ldtt_opcAtributo As Data.DataTable = capadatos.samm_datos.doc_documentoAtributo.f_dttdoc_documentoAtributos("id_documento= " & Me.a_int_idRegistro & " AND active = 1 and id_atributo=" & p_int_idAtributo & "", "id_opcionAtributo", "id, documentoAtributo", web.f_str_empresaActual("equ_equipo"))
+                    Dim ldtt_opcAtributo As Data.DataTable = capadatos.samm_datos.doc_documentoAtributo.f_dttdoc_documentoAtributos("id_documento= " & Me.a_int_idRegistro & " AND active = 1 and id_atributo=" & p_int_idAtributo & " and id_opcionAtributo=" & CInt(litm_opcion.Value) & "", "id_opcionAtributo", "id, documentoAtributo", web.f_str_empresaActual("equ_equipo"))
                     leqa_atributo = New capadatos.samm_datos.doc_documentoAtributo(CInt(ldtt_opcAtributo.Rows(0)("id")), CInt(web.f_int_usuarioActual))
                     leqa_atributo.a_str_documentoAtributo = p_txt_observaciones.Text
                     lbl_mensaje.Text &= leqa_atributo.f_strActualizar(Nothing)
@@ -734,7 +734,7 @@ Partial Class controles_general_atributos
                     leqa_datoActual.a_str_equipoAtributo = New DateTime(1900, 1, 1)
                 End If
 
-            Case enum_atributo_idTipo.listas
+            Case enum_atributo_idTipo.listas, enum_atributo_idTipo.extensionLista, enum_atributo_idTipo.consecutivo
                 Dim l_drp_lista As DropDownList = CType(p_fila.FindControl("drpValor"), DropDownList)
 
                 'Se carga el id del opcAtributo
@@ -746,7 +746,7 @@ Partial Class controles_general_atributos
                 Dim l_txt_observaciones As TextBox = CType(p_fila.FindControl("txtDescList"), TextBox)
 
                 If m_dtt_atributosEquipo Is Nothing Then
-                    m_dtt_atributosEquipo = capadatos.samm_datos.equ_equipoAtributo.f_dttequ_equipoAtributos("id_equipo=" & Me.a_int_idRegistro, "", "id,id_opcionatributo", web.f_str_empresaActual("equ_equipo"))
+                    m_dtt_atributosEquipo = capadatos.samm_datos.equ_equipoAtributo.f_dttequ_equipoAtributos("id_equipo=" & Me.a_int_idRegistro & " AND active = 1", "", "id,id_opcionatributo", web.f_str_empresaActual("equ_equipo"))
 
                 End If
 
@@ -834,7 +834,7 @@ Partial Class controles_general_atributos
 
 
                 If m_dtt_atributosEquipo Is Nothing Then
-                    m_dtt_atributosEquipo = capadatos.samm_datos.doc_documentoAtributo.f_dttdoc_documentoAtributos("id_documento=" & Me.a_int_idRegistro, "", "id,id_opcionatributo", web.f_str_empresaActual("doc_documento"))
+                    m_dtt_atributosEquipo = capadatos.samm_datos.doc_documentoAtributo.f_dttdoc_documentoAtributos("id_documento=" & Me.a_int_idRegistro & " AND active = 1", "", "id,id_opcionatributo", web.f_str_empresaActual("doc_documento"))
                 End If
 
                 s_guardarMultipleSeleccionDoc(chb_valor, CInt(llbl_idAtributo.Text), ltxt_DescListaMulti)

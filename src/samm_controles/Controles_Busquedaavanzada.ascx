@@ -51,6 +51,6 @@
       <samm:BotonImagen ID="imb_deseleccionar" runat="server" CausesValidation="false" ImageUrl="~/images/botones/deseleccionar.png" ToolTip="Quitar la selección" />
     </asp:Panel>
     <table id="tbl_grilla" runat="server"><tr><td><uc:grilla ID="grilla" runat="server" /></td></tr></table>
-    <table id="tbl_arbol" runat="server" visible="false"><tr><td><asp:TreeView ID="trv" runat="server" PopulateNodesFromClient="false" /></td></tr></table>
+    <table id="tbl_arbol" runat="server" visible="false"><tr><td><asp:TreeView ID="trv" runat="server" PopulateNodesFromClient="false" EnableClientScript="false" /></td></tr></table>
   </td></tr>
 </table>

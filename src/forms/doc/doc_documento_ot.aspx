@@ -2,5 +2,5 @@
 <asp:Content ContentPlaceHolderID="cph" runat="server">
   <h2>Orden de trabajo <asp:Label ID="lbl_documento" runat="server" /></h2>
   <uc:atributos ID="atr" runat="server" />
-  <p>Acción de la barra: <asp:Label ID="lbl_accion" runat="server" /></p>
+  <asp:UpdatePanel ID="upp_accion" runat="server"><ContentTemplate><p>Acción de la barra: <asp:Label ID="lbl_accion" runat="server" /></p></ContentTemplate></asp:UpdatePanel>
 </asp:Content>

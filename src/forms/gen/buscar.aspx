@@ -1,6 +1,7 @@
 <%@ Page Language="C#" AutoEventWireup="false" MasterPageFile="~/Site.master" Inherits="paginas.buscar" %>
 <asp:Content ContentPlaceHolderID="cph" runat="server">
   <h2>Búsquedas</h2>
+  <asp:UpdatePanel ID="upp_busquedas" runat="server"><ContentTemplate>
   <table class="busquedas">
     <tr><td>Zona (obligatoria)</td><td><uc:busquedaAvanzada ID="bus_zona" runat="server" a_str_tabla="gen_zona" a_int_nivelXDefecto="1" /></td><td><asp:Label ID="lbl_zona" runat="server" /></td></tr>
     <tr><td>Zona (opcional, niveles 1 y 2) <asp:Button ID="btn_limpiar" runat="server" Text="Limpiar" CausesValidation="false" /></td><td><uc:busquedaAvanzada ID="bus_zonaOpcional" runat="server" a_str_tabla="gen_zona" a_int_nivelXDefecto="1" /></td><td><asp:Label ID="lbl_zonaOpcional" runat="server" /></td></tr>
@@ -13,4 +14,5 @@
     <tr><td>Repuestos</td><td><uc:busquedaAvanzadaMultiple ID="bus_repuestos" runat="server" a_str_tabla="cat_catalogo.repuesto" /></td><td><asp:Label ID="lbl_repuestos" runat="server" /></td></tr>
     <tr><td>Sucursales</td><td><uc:busquedaAvanzadaMultiple ID="bus_sucursales" runat="server" a_str_tabla="ter_sucursal" /></td><td><asp:Label ID="lbl_sucursales" runat="server" /></td></tr>
   </table>
+  </ContentTemplate></asp:UpdatePanel>
 </asp:Content>
