@@ -27,14 +27,16 @@ Public Class PruebasAtributos
         Assert.Equal({"0", "1"}, l_campos.Where(Function(c) c.Key.StartsWith(l_accesorios & "chbValores$")).Select(Function(c) c.Key.Substring(c.Key.Length - 1)))
         Assert.Contains("CargarDatos(", l_nav.Html)
         Assert.Empty(Navegador.Texto(l_nav.Elemento("lbl_MensajeObli")).Trim)
-        l_nav.Pulsar(ACEPTAR, l_potencia & "txtValorNumerico", "30", l_color & "drpValor", "2", l_accesorios & "chbValores$1", Nothing, l_accesorios & "chbValores$2", "on", l_nav.Fila("Lote") & "drpValor", "9", l_obs & "txlValor", "Revisado")
+        l_nav.Pulsar(ACEPTAR, l_potencia & "txtValorNumerico", "30", l_color & "drpValor", "2", l_accesorios & "chbValores$1", Nothing, l_accesorios & "chbValores$2", "on", l_nav.Fila("Lote") & "drpValor", "9", l_nav.Fila("Montaje") & "drpValor", "8", l_obs & "txlValor", "Revisado")
         Assert.Equal("30", Valor("select equipoAtributo from equ_equipoAtributo where id_equipo = 1 and id_atributo = 4 and active = 1"))
         Assert.Equal("2", Valor("select id_opcionAtributo from equ_equipoAtributo where id_equipo = 1 and id_atributo = 2 and active = 1"))
         Assert.Equal("Revisado", Valor("select equipoAtributo from equ_equipoAtributo where id_equipo = 1 and id_atributo = 6"))
         Assert.Equal("4,6", Valor("select group_concat(id_opcionAtributo) from (select id_opcionAtributo from equ_equipoAtributo where id_equipo = 1 and id_atributo = 3 and active = 1 order by 1)"))
         Assert.Equal("0", Valor("select active from equ_equipoAtributo where id_equipo = 1 and id_opcionAtributo = 5"))
-        Assert.Equal("0", Valor("select count(*) from equ_equipoAtributo where id_atributo = 9"))
+        Assert.Equal("8,9", Valor("select group_concat(id_opcionAtributo) from (select id_opcionAtributo from equ_equipoAtributo where id_equipo = 1 and id_atributo in (8, 9) and active = 1 order by 1)"))
         Assert.Equal("30", l_nav.Campos()(l_nav.Fila("Potencia") & "txtValorNumerico"))
+        l_nav.Pulsar(ACEPTAR, l_accesorios & "chbValores$1", "on")
+        Assert.Equal("1", Valor("select count(*) from equ_equipoAtributo where id_equipo = 1 and id_opcionAtributo = 5 and active = 1"))
     End Sub
 
     <Fact>
@@ -61,6 +63,11 @@ Public Class PruebasAtributos
         Assert.Equal("8", Valor("select documentoAtributo from doc_documentoAtributo where id_documento = 1 and id_atributo = 13"))
         Assert.Equal("12", Valor("select id_opcionAtributo from doc_documentoAtributo where id_documento = 1 and id_atributo = 11"))
         Assert.Equal("14|ajuste fino", Valor("select id_opcionAtributo || '|' || documentoAtributo from doc_documentoAtributo where id_documento = 1 and id_atributo = 12 and active = 1"))
+        l_nav.Pulsar(ACEPTAR, l_trabajos & "chbValores$0", "on", l_trabajos & "txtDescList", "ambos")
+        Assert.Equal("13|ambos,14|ambos", Valor("select group_concat(o) from (select id_opcionAtributo || '|' || documentoAtributo as o from doc_documentoAtributo where id_documento = 1 and id_atributo = 12 and active = 1 order by 1)"))
+        l_nav.Pulsar(ACEPTAR, l_trabajos & "chbValores$0", Nothing)
+        l_nav.Pulsar(ACEPTAR, l_trabajos & "chbValores$0", "on")
+        Assert.Equal("1", Valor("select count(*) from doc_documentoAtributo where id_documento = 1 and id_opcionAtributo = 13 and active = 1"))
         Assert.StartsWith("20/12/2026", Valor("select documentoAtributo from doc_documentoAtributo where id_documento = 1 and id_atributo = 10"))
     End Sub
 

@@ -49,6 +49,16 @@ Public Class PruebasBarra
     End Sub
 
     <Fact>
+    Public Sub ElClicParcialMuestraLaAccionYNuevaOrdenAbreUnaOrdenDelEquipo()
+        Dim l_nav As New Navegador(m_sitio)
+        l_nav.Abrir("/forms/equ/equipo_atributos.aspx?id=1")
+        Assert.Matches("\|updatePanel\|ctl00_cph_upp_accion\|[^|]*guardar\|formulario", l_nav.PulsarParcial("ctl00$upp_barra", "ctl00$barra$imb_guardar"))
+        l_nav.Abrir(New Uri(Navegador.Atributo(l_nav.Elemento("lnk_nuevaOT"), "href")).PathAndQuery)
+        Assert.Contains("Creando el documento", Navegador.Texto(l_nav.Html))
+        Assert.Contains("Prioridad del cliente", Navegador.Texto(l_nav.Html))
+    End Sub
+
+    <Fact>
     Public Sub OcultarMostrarEInhabilitarTodos()
         Dim l_nav As New Navegador(m_sitio)
         l_nav.Abrir("/forms/doc/doc_documento_ot.aspx?id=1&usuario=1&ocultar=anular,guardar&mostrar=guardar,firmar&inhabilitar=1")

@@ -113,6 +113,17 @@ Public Class PruebasBusqueda
         Assert.Matches("Bombas .*Bombas centrífugas .*Bomba centrífuga 2 HP .*Bomba centrífuga 5 HP .*Motores .*Motor trifásico 10 HP", l_arbol)
         l_nav.Enviar("ctl00$cph$bus_modelo$trv", "__EVENTARGUMENT", "sel|1_0")
         Assert.Equal("Seleccionar: 3 Motor trifásico 10 HP", Navegador.Texto(l_nav.Elemento("lbl_modelo")).Trim)
+        Assert.DoesNotContain("TreeView_ToggleExpand", l_nav.Html)
+    End Sub
+
+    <Fact>
+    Public Sub J7_ConUnaUbicacionGuardadaElArbolEmpiezaEnElla()
+        Dim l_nav As New Navegador(m_sitio)
+        l_nav.Abrir("/forms/gen/buscar.aspx?ubicacion=2")
+        Assert.Equal("Edificio A", l_nav.Campos()(UBICACION & "txt_busqueda"))
+        l_nav.Pulsar(UBICACION & "imb_busquedaArbol")
+        Assert.Matches("(?s)>Edificio A<.*>Piso 1 A<.*>Piso 2 A<", l_nav.Html)
+        Assert.DoesNotContain(">Planta principal<", l_nav.Html)
     End Sub
 
     <Fact>
@@ -130,6 +141,10 @@ Public Class PruebasBusqueda
         Assert.Contains("ejecutarEdicion('ctl00_cph_bus_zonaOpcional_hdd_id','gen_zona'", Net.WebUtility.HtmlDecode(l_nav.Html))
         Assert.Contains("function s_busquedaAvanzada_ctl00_cph_bus_zonaOpcional()", l_nav.Html)
         Assert.Contains("shortcut.add('esc'", l_nav.Html)
+        Dim l_delta = l_nav.PulsarParcial("ctl00$cph$upp_busquedas", EQUIPO & "imb_busqueda", EQUIPO & "txt_busqueda", "EQ-00")
+        Assert.Contains("|updatePanel|ctl00_cph_upp_busquedas|", l_delta)
+        Assert.Contains("ubicarPop('ctl00_cph_bus_equipo_tbl_popup'", l_delta)
+        Assert.Matches("(?i)<select name=""[^""]*bus_prioridad\$drpListado""(\s+(?!onchange)\w+=""[^""]*"")*\s+onchange=""javascript:establecerFechaLimite\(", l_delta)
         l_nav.Abrir("/forms/gen/buscar.aspx?usuario=2&zona=2")
         Assert.Contains("ejecutarEdicionpestana('ctl00_cph_bus_zonaOpcional_hdd_id','" & m_sitio.Url & "/forms/gen','gen_zona'", Net.WebUtility.HtmlDecode(l_nav.Html))
         Dim l_script = New Net.Http.HttpClient().GetStringAsync(m_sitio.Url & "/js/Interfaz/busquedaAvanzada.js").Result

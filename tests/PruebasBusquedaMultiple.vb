@@ -52,6 +52,15 @@ Public Class PruebasBusquedaMultiple
     End Sub
 
     <Fact>
+    Public Sub AceptarYBuscarEnElPopupLleganALaPaginaEnPostBackParcial()
+        Dim l_nav As New Navegador(m_sitio)
+        l_nav.Abrir("/forms/gen/buscar.aspx")
+        l_nav.Pulsar(REPUESTOS & "bti_busqueda")
+        Assert.Matches("(?s)\|updatePanel\|ctl00_cph_upp_busquedas\|.*Seleccionar: 1,3 \|", l_nav.PulsarParcial(REPUESTOS & "UpdatePanel", REPUESTOS & "imb_aceptar", GRILLA & "ctl02$chb_seleccionar", "on", GRILLA & "ctl04$chb_seleccionar", "on"))
+        Assert.Matches("(?s)\|updatePanel\|ctl00_cph_upp_busquedas\|.*Seleccionar: 11 \| Termostato", l_nav.PulsarParcial(REPUESTOS & "UpdatePanel", REPUESTOS & "imb_buscar", REPUESTOS & "grd_buscar$ctl01$txt_buscar", "Termostato"))
+    End Sub
+
+    <Fact>
     Public Sub LasColumnasSiguenLosPermisosYLosTitulos()
         Dim l_nav As New Navegador(m_sitio)
         l_nav.Abrir("/forms/gen/buscar.aspx")

@@ -98,13 +98,29 @@ Public Class Navegador
 
     ''' <summary>Posts the form back with the given changes (Nothing removes a field), as the control named in p_objetivo.</summary>
     Public Function Enviar(ByVal p_objetivo As String, ParamArray p_cambios() As String) As String
+        Dim l_contenido As New FormUrlEncodedContent(Formulario(p_objetivo, p_cambios))
+        Return Leer(m_cliente.PostAsync(m_url, l_contenido).Result)
+    End Function
+
+    Private Function Formulario(ByVal p_objetivo As String, ByVal p_cambios() As String) As Dictionary(Of String, String)
         Dim l_dic = Campos()
         l_dic("__EVENTTARGET") = p_objetivo
         For l_int As Integer = 0 To p_cambios.Length - 1 Step 2
             If p_cambios(l_int + 1) Is Nothing Then l_dic.Remove(p_cambios(l_int)) Else l_dic(p_cambios(l_int)) = p_cambios(l_int + 1)
         Next
         m_url = New Uri(m_url, WebUtility.HtmlDecode(Atributo(Regex.Match(Html, "<form\b[^>]*>").Value, "action")))
-        Return Leer(m_cliente.PostAsync(m_url, New FormUrlEncodedContent(l_dic)).Result)
+        Return l_dic
+    End Function
+
+    ''' <summary>
+    ''' Clicks an image button as the ScriptManager does inside the update panel p_panel: a partial postback, whose
+    ''' answer (returned; the page is left as it was) holds only the panels that it refreshes and the scripts.
+    ''' </summary>
+    Public Function PulsarParcial(ByVal p_panel As String, ByVal p_nombre As String, ParamArray p_cambios() As String) As String
+        Dim l_dic = Formulario("", p_cambios.Concat({p_nombre & ".x", "1", p_nombre & ".y", "1", "ctl00$scm", p_panel & "|" & p_nombre, "__ASYNCPOST", "true"}).ToArray)
+        Dim l_msj As New HttpRequestMessage(HttpMethod.Post, m_url) With {.Content = New FormUrlEncodedContent(l_dic)}
+        l_msj.Headers.Add("X-MicrosoftAjax", "Delta=true")
+        Return WebUtility.HtmlDecode(m_cliente.SendAsync(l_msj).Result.Content.ReadAsStringAsync().Result)
     End Function
 
     ''' <summary>Clicks an image button: its name.x and name.y go with the form.</summary>
