@@ -123,7 +123,7 @@ Public Class buscar : Inherits samm_web.FormularioASPX
             bus_zonaOpcional.textoBocadillo = "Zona donde está el equipo"
             bus_equipo.a_bln_habilitaEdicion = True
             bus_equipo.a_str_parametros = "origen=buscar"
-            'A stored selection and a disabled search: ?zona=, ?equipo=, ?deshabilitar=1 (a caption instead of the search, ?texto=, and ?ubicacion=, below)
+            'A stored selection and a disabled search: ?zona=, ?equipo=, ?deshabilitar=1 (below: ?ubicacion=, and ?texto=, a caption instead of the search)
             If Request.QueryString("zona") <> "" Then bus_zonaOpcional.ValorSeleccionado = CInt(Request.QueryString("zona"))
             If Request.QueryString("equipo") <> "" Then bus_equipo.ValorSeleccionado = CInt(Request.QueryString("equipo"))
             bus_zona.a_bol_deshabilitar = Request.QueryString("deshabilitar") = "1"
