@@ -32,7 +32,7 @@ Public Class PruebasBarra
         Assert.Equal("FAC: Factura de venta" & vbNewLine & "COT: Cotización de servicio", Navegador.Atributo(l_nav.Elemento("ctl00_barra_imb_genFac"), "title"))
         Assert.Contains("window.open('../../forms/doc/doc_documento_ot.aspx?id=1','',", Html(l_nav, "lnk_atributosDocumento"))
         Assert.Contains("href=""" & m_sitio.Url & "/forms/equ/equipo_atributos.aspx?id=1""", Html(l_nav, "lnk_equipo"))
-        Assert.Matches("href=""https://ayuda.samm.example/manual\?t=\w+&p=\w+""", Html(l_nav, "lnk_ayuda"))
+        Assert.Matches("href=""https://ayuda.samm.example/manual\?t=\w+""", Html(l_nav, "lnk_ayuda"))
         Assert.Contains("popup_ventanaNuevo('gen_archivo','' ,'' ,'' ,'&id=1&tiar=2')", Html(l_nav, "imb_archivosFotos"))
         Assert.Contains("popup_ventanaNuevo('doc_documento_ot','firma',null,null,'&qry=r=7|id=1|acep=1');return false;", Html(l_nav, "imb_firmar"))
         Assert.Contains("exportarReporte.aspx?r=4&", Html(l_nav, "imb_descargar_pdf"))
@@ -41,6 +41,9 @@ Public Class PruebasBarra
         Assert.Equal("guardar|formulario", Navegador.Texto(l_nav.Elemento("lbl_accion")).Trim)
         l_nav.Enviar("ctl00$barra$lnk_anular")
         Assert.Equal("anular|formulario", Navegador.Texto(l_nav.Elemento("lbl_accion")).Trim)
+        l_nav.Abrir("/forms/doc/doc_documento_ot.aspx?id=1&nota=a/b")
+        Assert.Contains("popup_ventanaNuevo('doc_documento_ot','firma',", Html(l_nav, "imb_firmar"))
+        Assert.Matches("Archivos \(3\) .*Fotos \(2\)", Navegador.Texto(Barra(l_nav)))
         l_nav.Abrir("/forms/doc/doc_documento_ot.aspx?id=3&usuario=2")
         Assert.Equal({"guardar", "-anular", "|", "atributosDocumento", "-ayuda", "-equipo", "-genFac", "|", "archivos", "-archivosFotos", "-firmar"}, Botones(l_nav))
         Assert.Equal("Generar documento", Navegador.Atributo(l_nav.Elemento("ctl00_barra_imb_genFac"), "title"))
@@ -83,8 +86,12 @@ Public Class PruebasBarra
             Assert.Matches("Archivos \(3\) .*Fotos \(1\)", Navegador.Texto(Barra(l_nav)))
             l_nav.Abrir("/forms/doc/doc_documento_ot.aspx?id=3")
             Assert.Matches("Archivos \(0\) .*Fotos \(0\)", Navegador.Texto(Barra(l_nav)))
+            m_sitio.Consultar("update gui_funcionalidad set url = '/forms/gen/archivos.aspx?orden=1' where id = 19")
+            l_nav.Abrir("/forms/doc/doc_documento_ot.aspx?id=1")
+            Assert.Matches("Archivos \(3\) .*Fotos \(1\)", Navegador.Texto(Barra(l_nav)))
         Finally
             m_sitio.Consultar("update gen_config set valor = '1' where config = 'archivosEnBD'")
+            m_sitio.Consultar("update gui_funcionalidad set url = '/forms/gen/archivos.aspx' where id = 19")
         End Try
     End Sub
 End Class

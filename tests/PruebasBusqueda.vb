@@ -92,6 +92,7 @@ Public Class PruebasBusqueda
         l_nav.Abrir("/forms/gen/buscar.aspx")
         l_nav.Pulsar(UBICACION & "imb_busquedaArbol")
         Assert.Contains(">Planta principal<", l_nav.Html)
+        Assert.Contains("popup_ventanaNuevo('gen_ubicacion','','','','&nx=ctl00_cph_bus_ubicacion');", Net.WebUtility.HtmlDecode(l_nav.Elemento("bus_ubicacion_imb_nuevo")))
         Assert.DoesNotContain(">Edificio A<", l_nav.Html)
         l_nav.Enviar(UBICACION & "trv", "__EVENTARGUMENT", "ec|0_1")
         Assert.Contains(">Edificio A<", l_nav.Html)
@@ -114,6 +115,14 @@ Public Class PruebasBusqueda
         l_nav.Enviar("ctl00$cph$bus_modelo$trv", "__EVENTARGUMENT", "sel|1_0")
         Assert.Equal("Seleccionar: 3 Motor trifásico 10 HP", Navegador.Texto(l_nav.Elemento("lbl_modelo")).Trim)
         Assert.DoesNotContain("TreeView_ToggleExpand", l_nav.Html)
+        m_sitio.Consultar("update gen_familia set eid = '02'")
+        Try
+            l_nav.Abrir("/forms/gen/buscar.aspx")
+            l_nav.Enviar("", "ctl00$cph$btn_familias", "Por familias")
+            Assert.DoesNotContain(">Bombas<", l_nav.Html)
+        Finally
+            m_sitio.Consultar("update gen_familia set eid = '01'")
+        End Try
     End Sub
 
     <Fact>

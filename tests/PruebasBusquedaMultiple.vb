@@ -45,10 +45,16 @@ Public Class PruebasBusquedaMultiple
         l_nav.Pulsar(REPUESTOS & "bti_busqueda")
         l_nav.Pulsar(REPUESTOS & "imb_aceptar")
         Assert.StartsWith("Seleccionar: 4,10 |", Navegador.Texto(l_nav.Elemento("lbl_repuestos")).Trim)
+        l_nav.Pulsar(REPUESTOS & "bti_busqueda")
+        l_nav.Pulsar(REPUESTOS & "imb_buscar", REPUESTOS & "grd_buscar$ctl01$txt_buscar", "Impulsor", REPUESTOS & "grd_buscar$ctl03$txt_buscar", "")
+        Assert.Equal({"4", "10"}, Filas(l_nav))
         l_nav.Enviar(REPUESTOS & "txt_busqueda", REPUESTOS & "txt_busqueda", "")
         Assert.Equal("", l_nav.Campos()(REPUESTOS & "txt_busqueda"))
         l_nav.Pulsar(REPUESTOS & "bti_busqueda")
         Assert.Equal("0", Navegador.Texto(l_nav.Elemento("bus_repuestos_lbl_cantidad2")).Trim)
+        l_nav.Pulsar(REPUESTOS & "imb_buscar", REPUESTOS & "grd_buscar$ctl01$txt_buscar", "Termostato")
+        l_nav.Pulsar(REPUESTOS & "bti_busqueda")
+        Assert.Contains("=false; }window.setTimeout('llamaUbicarPop()', 0);", l_nav.Html)
     End Sub
 
     <Fact>

@@ -13,9 +13,10 @@ Public Class controles_busquedaAvanzada : Inherits busquedaAvanzada
     ''' </summary>
     Dim m_int_posicionBusquedaGrilla As Integer = 1
     ''' <summary>
-    ''' 0 means no family level, 1 means sub-families, 2 means models.
+    ''' 0 means no family level, 1 means sub-families, 2 means models. It starts at 1, so a family node expanded on a
+    ''' later postback loads its sub-families, or else its models.
     ''' </summary>
-    Dim m_bol_arbolFamilia As Integer = 0
+    Dim m_bol_arbolFamilia As Integer = 1
     Dim m_str_modelo As String = ""
     ''' <summary>
     ''' True while the tree shows the record hierarchy. Kept in view state, so nodes expanded on later postbacks
@@ -48,7 +49,7 @@ Public Class controles_busquedaAvanzada : Inherits busquedaAvanzada
     End Property
     Public Property a_bol_recursivArbol() As Boolean
         Get
-            Return Not (imb_busquedaArbol.Visible)
+            Return imb_busquedaArbol.Visible
         End Get
         Set(value As Boolean)
             imb_busquedaArbol.Visible = value
@@ -453,7 +454,7 @@ Public Class controles_busquedaAvanzada : Inherits busquedaAvanzada
             imb_nuevo.OnClientClick = "establecerHdd('" & hdd_id.ClientID & "');popup_ventanaNuevo('" & Me.a_str_tabla.Replace(".", "_") & "','','','','&" & Me.a_str_parametros & "&nx=" & Me.ClientID & "');return false;"
             imb_nuevoDRP.OnClientClick = "establecerHdd('" & hdd_id.ClientID & "');popup_ventanaNuevo('" & Me.a_str_tabla.Replace(".", "_") & "','','','','&" & Me.a_str_parametros & "&nx=" & Me.ClientID & "');return false;"
         Else
-            imb_nuevo.OnClientClick = "establecerHdd('" & hdd_id.ClientID & "');popup_ventanaNuevo('" & Me.a_str_tabla.Replace(".", "_") & "','','','','&nx = " & Me.ClientID & " ');return false;"
+            imb_nuevo.OnClientClick = "establecerHdd('" & hdd_id.ClientID & "');popup_ventanaNuevo('" & Me.a_str_tabla.Replace(".", "_") & "','','','','&nx=" & Me.ClientID & "');return false;"
             imb_nuevoDRP.OnClientClick = "establecerHdd('" & hdd_id.ClientID & "');popup_ventanaNuevo('" & Me.a_str_tabla.Replace(".", "_") & "','','','','&nx=" & Me.ClientID & "');return false;"
         End If
 
@@ -1612,7 +1613,7 @@ Public Class controles_busquedaAvanzada : Inherits busquedaAvanzada
     ''' <summary>
     ''' m_bol_tipoArbol picks the record hierarchy. Otherwise m_bol_arbolFamilia picks the family
     ''' tree level: 1 loads sub-families and 2 loads equipment models. The family fields are plain
-    ''' fields, so they start at their defaults on every request.
+    ''' fields, so on every request the level starts at 1 and the models are those of the node's own family.
     ''' </summary>
     Protected Sub s_enlazarNodo(sender As Object, e As TreeNodeEventArgs) Handles trv.TreeNodePopulate
         If m_bol_tipoArbol Then
@@ -1682,7 +1683,6 @@ Public Class controles_busquedaAvanzada : Inherits busquedaAvanzada
 
             For Each l_drw_Fila As DataRow In l_dtt_tabla.Rows
                 l_nod_Nodo = New TreeNode(l_drw_Fila("familia"), l_drw_Fila("id"))
-                ' Only the last row's code remains. s_crearNodosModelos uses it to load models.
                 Me.m_str_modelo = l_drw_Fila("familia_codigo")
 
                 ' Long names are cut to 53 characters, and the full text stays in the tooltip.
@@ -1700,7 +1700,7 @@ Public Class controles_busquedaAvanzada : Inherits busquedaAvanzada
                 l_nod_Nodo.Expand()
             Next
 
-            Me.trv.Nodes(0).Expand()
+            If Me.trv.Nodes.Count > 0 Then Me.trv.Nodes(0).Expand()
 
         End If
     End Sub
@@ -1743,6 +1743,7 @@ Public Class controles_busquedaAvanzada : Inherits busquedaAvanzada
         Dim l_dtt_tabla As DataTable
         Dim l_nod_Nodo As TreeNode
 
+        Me.m_str_modelo = capadatos.samm_datos.registro.f_dtt_ejecutar("SELECT familia_codigo FROM gen_familia WHERE id = @p0", p_node.Value).Rows(0)("familia_codigo")
         l_dtt_tabla = capadatos.samm_datos.cat_catalogo_equipo.f_dttcat_catalogo_equipos("cat_catalogo_equipo_gen_familia_familia_codigo='" & Me.m_str_modelo.ToString().Replace("'", "''") & "'", _
                                                                      "", _
                                                                      "id, [catalogo.equipo]", _
@@ -2006,7 +2007,7 @@ Public Class controles_busquedaAvanzada : Inherits busquedaAvanzada
     ''' </summary>
     Protected Sub Page_PreRender(sender As Object, e As EventArgs) Handles Me.PreRender
         If Me.hdi_drpselect.Value <> "" Then
-            If CType(Me.Page, samm_web.FormularioASPX).popup IsNot Nothing Then
+            If TypeOf Me.Page Is samm_web.FormularioASPX AndAlso CType(Me.Page, samm_web.FormularioASPX).popup IsNot Nothing Then
                 CType(Me.Page, samm_web.FormularioASPX).popup.a_str_valorbus = Me.UniqueID & "|" & Me.hdi_drpselect.Value
             End If
         End If

@@ -204,8 +204,8 @@ Public Class controles_barraHerramientas
     End Function
 
     Private Sub s_cargarBotonesDesdeBD()
-        ' Last URL segment. A query string is dropped later by splitting on ".aspx".
-        Dim p_str_nombreControl As String = Request.RawUrl.Split("/")(Request.RawUrl.Split("/").Length - 1)
+        ' Last segment of the page's path, without the query string.
+        Dim p_str_nombreControl As String = Request.FilePath.Split("/")(Request.FilePath.Split("/").Length - 1)
         ' The company page is configured under the name gen_empresa.
         If p_str_nombreControl = "empresa.aspx" Then p_str_nombreControl = "gen_empresa.aspx"
         Dim p_int_idFuncionalidad As Integer
@@ -302,7 +302,7 @@ Public Class controles_barraHerramientas
         Dim cel_img As HtmlTableCell = New HtmlTableCell
         Dim cel_txt As HtmlTableCell = New HtmlTableCell
 
-        Dim nombrePagina = Split(Request.RawUrl.Split("/")(Request.RawUrl.Split("/").Length - 1), ".aspx")(0)
+        Dim nombrePagina = Split(Request.FilePath.Split("/")(Request.FilePath.Split("/").Length - 1), ".aspx")(0)
 
         mostrarControl = f_bol_mostrarControl(p_bol_enable, p_str_commando)
 
@@ -480,9 +480,8 @@ Public Class controles_barraHerramientas
                                 Exit For
                             End If
                         Next
-                    Else
-                        .Text = p_str_texto & " (" & f_str_contarArchivos("archivos") & ")"
                     End If
+                    If .Text = "" Then .Text = p_str_texto & " (" & f_str_contarArchivos("archivos") & ")"
                 Else
                     .Text = p_str_texto
 
@@ -538,10 +537,10 @@ Public Class controles_barraHerramientas
     End Function
 
     ''' <summary>
-    ''' Sends the API token and the current session id in the query string of the external URL.
+    ''' Sends the API token in the query string of the external URL. The session id stays on this site.
     ''' </summary>
     Private Function f_str_parametrosAuth() As String
-        Return "?t=" & f_str_tokenAPI() & "&p=" & HttpContext.Current.Session.SessionID
+        Return "?t=" & f_str_tokenAPI()
     End Function
 
     Private Sub s_crearSeparador(ByVal p_str_funcionalidad As String)
@@ -650,7 +649,7 @@ Public Class controles_barraHerramientas
     Public Function f_str_contarArchivosCarpeta(ByVal str_commando As String, ByVal p_str_filtro As String) As Integer
         Dim files() As String = Nothing
         Dim intValorCarpeta As Integer = 0
-        Dim p_str_nombreControl As String = Request.RawUrl.Split("/")(Request.RawUrl.Split("/").Length - 1)
+        Dim p_str_nombreControl As String = Request.FilePath.Split("/")(Request.FilePath.Split("/").Length - 1)
         Dim param As String = f_str_parametro(str_commando, False)
 
         ' The object id is whatever follows the last "=" in the command's parameters, so those
@@ -686,7 +685,7 @@ Public Class controles_barraHerramientas
         Dim dtt_bd_archivos As DataTable
         Dim intValorBD As Integer = 0
         Dim param As String = f_str_parametro(str_commando, False)
-        Dim p_str_nombreControl As String = Request.RawUrl.Split("/")(Request.RawUrl.Split("/").Length - 1)
+        Dim p_str_nombreControl As String = Request.FilePath.Split("/")(Request.FilePath.Split("/").Length - 1)
 
         dtt_bd_archivos = capaDatos.samm_datos.gen_archivo.f_dttgen_archivos("tabla='" & p_str_nombreControl.Split(".")(0).Replace("'", "''") & "' AND idObjeto= '" & param.Split("=")(f_str_parametro(str_commando, False).Split("=").Length - 1) & "'" & IIf(String.IsNullOrEmpty(p_str_filtro), String.Empty, " AND " & p_str_filtro), "1", "count(id)", "01")
         intValorBD = CType(dtt_bd_archivos.Rows(0).Item(0), Integer)

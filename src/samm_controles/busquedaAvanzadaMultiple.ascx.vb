@@ -356,7 +356,7 @@ Partial Class controles_general_busquedaAvanzadaMultiple
         imb_aceptar.Attributes.Add("onmouseout", "MM_swapImgRestore();")
         imb_aceptar.Attributes.Add("onmouseover", "MM_swapImage('" & imb_aceptar.ClientID & "','','../../images/botones_rol/aceptar.png',1);")
 
-        If Me.Request.Url.PathAndQuery.Contains("/formNuevo.aspx") Then
+        If Me.Request.Url.PathAndQuery.Contains("/formNuevo.aspx") And Not bti_busqueda.OnClientClick.Contains("s_maximizar();") Then
             bti_busqueda.OnClientClick += "s_maximizar();"
         End If
         If bti_cerrar.OnClientClick = "" Then
@@ -457,7 +457,7 @@ Partial Class controles_general_busquedaAvanzadaMultiple
         If hdd_valorSeleccionado_unresultado.Value = "" Then
             ScriptManager.RegisterStartupScript(Me, Me.GetType, "FocusScript", "function llamaUbicarPop(){try {pCerrado" & Me.ClientID.Replace("/", "_").Replace(".", "_") & "=false; ubicarPop('" & tbl_popup.ClientID & "','" & DirectCast(Page.Master, samm_web.MasterPage).s_clientHiddenPOPUP & "','" & hdd_tbl_posX.ClientID & "','" & hdd_tbl_posY.ClientID & "');} catch (ex) {alert(ex)}}window.setTimeout('llamaUbicarPop()', 0);", True)
         Else
-            ScriptManager.RegisterStartupScript(Me, Me.GetType, "FocusScript", "function llamaUbicarPop(){pCerrado" & Me.ClientID.Replace("/", "_").Replace(".", "_") & "=false; }}window.setTimeout('llamaUbicarPop()', 0);", True)
+            ScriptManager.RegisterStartupScript(Me, Me.GetType, "FocusScript", "function llamaUbicarPop(){pCerrado" & Me.ClientID.Replace("/", "_").Replace(".", "_") & "=false; }window.setTimeout('llamaUbicarPop()', 0);", True)
         End If
     End Sub
 
@@ -534,8 +534,8 @@ Partial Class controles_general_busquedaAvanzadaMultiple
                             m_dtt_avanzada.Rows(m_dtt_avanzada.Rows.Count - 1)(m_dtc_columna.ColumnName) = m_dtr_filaSeleccionado(m_dtc_columna.ColumnName)
                         End If
                     Next
-                    m_bln_existe = False
                 End If
+                m_bln_existe = False
             Next
         End If
         ' Every row starts at 1 and rows already chosen get 0. Sorting on this column ascending
@@ -602,7 +602,7 @@ Partial Class controles_general_busquedaAvanzadaMultiple
                             m_bln_encontrada = True
                         End If
                     Next
-                    If Not m_bln_encontrada And a_bln_correccion Then
+                    If Not m_bln_encontrada And a_bln_correccion And Array.IndexOf(ValorSeleccionado.Split(","), CStr(m_dtr_filasSeleccionado("id"))) < 0 Then
                         If ValorSeleccionado <> "" Then
                             ValorSeleccionado &= "," & m_dtr_filasSeleccionado("id")
                         Else
