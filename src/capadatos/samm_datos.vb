@@ -165,6 +165,8 @@ Public Class doc_documento : Inherits registro
     Public Property a_str_documento As String
     Public Property a_dat_fecha_fh As DateTime
     Public Property a_dat_fechaCierre_ff As DateTime
+    Protected Sub New()
+    End Sub
     Public Sub New(ByVal p_int_usuario As Integer)
         MyBase.New(p_int_usuario)
     End Sub
@@ -185,6 +187,8 @@ End Class
 Public Class doc_documento_equipo : Inherits doc_documento
     Public Property a_int_id_equipo As Integer
     Public Property a_int_id_sucursal As Integer
+    Protected Sub New()
+    End Sub
     Public Sub New(ByVal p_int_usuario As Integer)
         MyBase.New(p_int_usuario)
     End Sub
@@ -195,12 +199,6 @@ End Class
 
 <Serializable>
 Public Class doc_documento_solicitud : Inherits doc_documento_equipo
-    Public Sub New(ByVal p_int_usuario As Integer)
-        MyBase.New(p_int_usuario)
-    End Sub
-    Public Sub New(ByVal p_int_id As Integer, ByVal p_int_usuario As Integer)
-        MyBase.New(p_int_id, p_int_usuario)
-    End Sub
 End Class
 
 <Serializable>
@@ -215,71 +213,32 @@ End Class
 
 <Serializable>
 Public Class doc_documento_cotizacion : Inherits doc_documento_equipo
-    Public Sub New(ByVal p_int_usuario As Integer)
-        MyBase.New(p_int_usuario)
-    End Sub
-    Public Sub New(ByVal p_int_id As Integer, ByVal p_int_usuario As Integer)
-        MyBase.New(p_int_id, p_int_usuario)
-    End Sub
 End Class
 
 <Serializable>
 Public Class doc_documento_salida : Inherits doc_documento
-    Public Sub New(ByVal p_int_usuario As Integer)
-        MyBase.New(p_int_usuario)
-    End Sub
-    Public Sub New(ByVal p_int_id As Integer, ByVal p_int_usuario As Integer)
-        MyBase.New(p_int_id, p_int_usuario)
-    End Sub
 End Class
 
 <Serializable>
 Public Class doc_documento_entrada : Inherits doc_documento
-    Public Sub New(ByVal p_int_usuario As Integer)
-        MyBase.New(p_int_usuario)
-    End Sub
-    Public Sub New(ByVal p_int_id As Integer, ByVal p_int_usuario As Integer)
-        MyBase.New(p_int_id, p_int_usuario)
-    End Sub
 End Class
 
 <Serializable>
 Public Class doc_documento_ordenCompra : Inherits doc_documento
-    Public Sub New(ByVal p_int_usuario As Integer)
-        MyBase.New(p_int_usuario)
-    End Sub
-    Public Sub New(ByVal p_int_id As Integer, ByVal p_int_usuario As Integer)
-        MyBase.New(p_int_id, p_int_usuario)
-    End Sub
 End Class
 
 <Serializable>
 Public Class doc_documento_requisicion : Inherits doc_documento
-    Public Sub New(ByVal p_int_usuario As Integer)
-        MyBase.New(p_int_usuario)
-    End Sub
-    Public Sub New(ByVal p_int_id As Integer, ByVal p_int_usuario As Integer)
-        MyBase.New(p_int_id, p_int_usuario)
-    End Sub
 End Class
 
 <Serializable>
 Public Class doc_documento_traslado : Inherits doc_documento
-    Public Sub New(ByVal p_int_usuario As Integer)
-        MyBase.New(p_int_usuario)
-    End Sub
-    Public Sub New(ByVal p_int_id As Integer, ByVal p_int_usuario As Integer)
-        MyBase.New(p_int_id, p_int_usuario)
-    End Sub
 End Class
 
 <Serializable>
 Public Class doc_estadoTipoDocumento : Inherits registro
     Public Property a_bol_editaDocumento As Boolean
     Public Property a_int_id_tipoDocumento As Integer
-    Public Sub New(ByVal p_int_usuario As Integer)
-        MyBase.New(p_int_usuario)
-    End Sub
     Public Sub New(ByVal p_int_id As Integer, ByVal p_int_usuario As Integer)
         MyBase.New(p_int_id, p_int_usuario)
     End Sub
@@ -332,9 +291,6 @@ End Class
 <Serializable>
 Public Class equ_equipo : Inherits registro
     Public Property a_str_equipo As String
-    Public Sub New(ByVal p_int_usuario As Integer)
-        MyBase.New(p_int_usuario)
-    End Sub
     Public Sub New(ByVal p_int_id As Integer, ByVal p_int_usuario As Integer)
         MyBase.New(p_int_id, p_int_usuario)
     End Sub
@@ -346,9 +302,6 @@ End Class
 <Serializable>
 Public Class gen_config : Inherits registro
     Public Property a_str_valor As String
-    Public Sub New(ByVal p_int_usuario As Integer)
-        MyBase.New(p_int_usuario)
-    End Sub
     Public Sub New(ByVal p_int_id As Integer, ByVal p_int_usuario As Integer)
         MyBase.New(p_int_id, p_int_usuario)
     End Sub
@@ -360,9 +313,6 @@ End Class
 <Serializable>
 Public Class doc_prioridadDocumento : Inherits registro
     Public Property a_int_tiempoRespuesta As Integer
-    Public Sub New(ByVal p_int_usuario As Integer)
-        MyBase.New(p_int_usuario)
-    End Sub
     Public Sub New(ByVal p_int_id As Integer, ByVal p_int_usuario As Integer)
         MyBase.New(p_int_id, p_int_usuario)
     End Sub
