@@ -14,7 +14,7 @@ Public Class PruebasAtributos
     End Function
 
     <Fact>
-    Public Sub J1_ElEquipoMuestraSusValoresYAceptarLosGuarda()
+    Public Sub ElEquipoMuestraSusValoresYAceptarLosGuarda()
         Dim l_nav As New Navegador(m_sitio)
         l_nav.Abrir("/forms/equ/equipo_atributos.aspx?id=1")
         Dim l_campos = l_nav.Campos()
@@ -40,7 +40,7 @@ Public Class PruebasAtributos
     End Sub
 
     <Fact>
-    Public Sub J1_SinValoresObligatoriosAvisaYSinPermisoNoSePuedeAceptar()
+    Public Sub SinValoresObligatoriosAvisaYSinPermisoNoSePuedeAceptar()
         Dim l_nav As New Navegador(m_sitio)
         l_nav.Abrir("/forms/equ/equipo_atributos.aspx?id=2")
         Assert.Contains("Hay campos obligatorios sin valor", Navegador.Texto(l_nav.Elemento("lbl_MensajeObli")))
@@ -52,7 +52,7 @@ Public Class PruebasAtributos
     End Sub
 
     <Fact>
-    Public Sub J2_LaOrdenGuardadaMuestraYGuardaSusAtributos()
+    Public Sub LaOrdenGuardadaMuestraYGuardaSusAtributos()
         Dim l_nav As New Navegador(m_sitio)
         l_nav.Abrir("/forms/doc/doc_documento_ot.aspx?id=1")
         Assert.Contains("OTC-1 Revisión de la bomba", Navegador.Texto(l_nav.Html))
@@ -74,14 +74,14 @@ Public Class PruebasAtributos
     <Theory>
     <InlineData("/forms/doc/doc_documento_ot.aspx?id=2", "el estado Cerrada no permite editar")>
     <InlineData("/forms/doc/doc_documento_ot.aspx?id=3&usuario=2", "el rol 2 no tiene editarinfoadicional")>
-    Public Sub J2_AceptarSeDeshabilitaPorEstadoOPermiso(ByVal p_ruta As String, ByVal p_motivo As String)
+    Public Sub AceptarSeDeshabilitaPorEstadoOPermiso(ByVal p_ruta As String, ByVal p_motivo As String)
         Dim l_nav As New Navegador(m_sitio)
         l_nav.Abrir(p_ruta)
         Assert.True(l_nav.Elemento("btiAceptar").Contains("disabled=""disabled"""), p_motivo)
     End Sub
 
     <Fact>
-    Public Sub J3_LaOrdenNuevaSeCreaConSusAtributos()
+    Public Sub LaOrdenNuevaSeCreaConSusAtributos()
         Dim l_nav As New Navegador(m_sitio)
         l_nav.Abrir("/forms/doc/doc_documento_ot.aspx?subtipo=1&equipo=3&documento=Orden%20de%20prueba")
         Dim l_temp = IO.Path.Combine(m_sitio.Raiz, "src", "archivos", "temp", "doc_documento_ot_1.dat")
@@ -106,7 +106,7 @@ Public Class PruebasAtributos
     <InlineData("ftp://192.0.2.10/manual.pdf", "ftp://192.0.2.10/manual.pdf")>
     <InlineData("https://fabricante.com", "https://fabricante.com")>
     <InlineData("esto no es una url", Nothing)>
-    Public Sub J4_LaUrlValidaTieneSuEnlace(ByVal p_url As String, ByVal p_enlace As String)
+    Public Sub LaUrlValidaTieneSuEnlace(ByVal p_url As String, ByVal p_enlace As String)
         Dim l_nav As New Navegador(m_sitio)
         l_nav.Abrir("/forms/equ/equipo_atributos.aspx?id=4")
         l_nav.Pulsar(ACEPTAR, l_nav.Fila("Manual") & "txtValor", p_url)

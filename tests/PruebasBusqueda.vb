@@ -19,7 +19,7 @@ Public Class PruebasBusqueda
     End Function
 
     <Fact>
-    Public Sub J5_LaListaOrdenaLaJerarquiaYCambiarlaSelecciona()
+    Public Sub LaListaOrdenaLaJerarquiaYCambiarlaSelecciona()
         Dim l_nav As New Navegador(m_sitio)
         l_nav.Abrir("/forms/gen/buscar.aspx")
         Assert.Equal({"=-- Seleccione --", "1=Colombia", "2=..Antioquia", "4=....Envigado", "3=....Medellín", "5=..Cundinamarca", "6=....Bogotá"}, Opciones(l_nav, "bus_zona_drpListado").Where(Function(o) Not o.StartsWith("20=")))
@@ -36,7 +36,7 @@ Public Class PruebasBusqueda
     <Theory>
     <InlineData("3", "(Modificado) Medellín")>
     <InlineData("7", "(Eliminado) Zona retirada")>
-    Public Sub J5_LaSeleccionQueElFiltroDejaFueraSeMarca(ByVal p_zona As String, ByVal p_texto As String)
+    Public Sub LaSeleccionQueElFiltroDejaFueraSeMarca(ByVal p_zona As String, ByVal p_texto As String)
         Dim l_nav As New Navegador(m_sitio)
         l_nav.Abrir("/forms/gen/buscar.aspx?zona=" & p_zona)
         Assert.Contains(p_zona & "=" & p_texto, Opciones(l_nav, "bus_zonaOpcional_drpListado"))
@@ -44,7 +44,7 @@ Public Class PruebasBusqueda
     End Sub
 
     <Fact>
-    Public Sub J5_ElTextoYLaDeshabilitacion()
+    Public Sub ElTextoYLaDeshabilitacion()
         Dim l_nav As New Navegador(m_sitio)
         l_nav.Abrir("/forms/gen/buscar.aspx?texto=Solo%20lectura&deshabilitar=1")
         Dim l_panel = l_nav.Elemento("bus_zona_pnl_control")
@@ -55,7 +55,7 @@ Public Class PruebasBusqueda
     End Sub
 
     <Fact>
-    Public Sub J6_LaBusquedaPruebaCadaColumnaYAceptaUnaSolaCoincidencia()
+    Public Sub LaBusquedaPruebaCadaColumnaYAceptaUnaSolaCoincidencia()
         Dim l_nav As New Navegador(m_sitio)
         l_nav.Abrir("/forms/gen/buscar.aspx")
         Assert.Contains(EQUIPO & "txt_busqueda", l_nav.Html)
@@ -72,7 +72,7 @@ Public Class PruebasBusqueda
     End Sub
 
     <Fact>
-    Public Sub J6_SinCoincidenciasElPopupQuedaComoEmpiezaYSePuedeDeseleccionar()
+    Public Sub SinCoincidenciasElPopupQuedaComoEmpiezaYSePuedeDeseleccionar()
         Dim l_nav As New Navegador(m_sitio)
         l_nav.Abrir("/forms/gen/buscar.aspx?equipo=13")
         Assert.Equal("(Eliminado) Prensa", l_nav.Campos()(EQUIPO & "txt_busqueda"))
@@ -87,7 +87,7 @@ Public Class PruebasBusqueda
     End Sub
 
     <Fact>
-    Public Sub J7_ElArbolSeLlenaAlAbrirYSeleccionarMuestraLaRuta()
+    Public Sub ElArbolSeLlenaAlAbrirYSeleccionarMuestraLaRuta()
         Dim l_nav As New Navegador(m_sitio)
         l_nav.Abrir("/forms/gen/buscar.aspx")
         l_nav.Pulsar(UBICACION & "imb_busquedaArbol")
@@ -106,7 +106,7 @@ Public Class PruebasBusqueda
     End Sub
 
     <Fact>
-    Public Sub J7_ElArbolDeFamiliasLlegaALosModelos()
+    Public Sub ElArbolDeFamiliasLlegaALosModelos()
         Dim l_nav As New Navegador(m_sitio)
         l_nav.Abrir("/forms/gen/buscar.aspx")
         l_nav.Enviar("", "ctl00$cph$btn_familias", "Por familias")
@@ -126,7 +126,7 @@ Public Class PruebasBusqueda
     End Sub
 
     <Fact>
-    Public Sub J7_ConUnaUbicacionGuardadaElArbolEmpiezaEnElla()
+    Public Sub ConUnaUbicacionGuardadaElArbolEmpiezaEnElla()
         Dim l_nav As New Navegador(m_sitio)
         l_nav.Abrir("/forms/gen/buscar.aspx?ubicacion=2")
         Assert.Equal("Edificio A", l_nav.Campos()(UBICACION & "txt_busqueda"))
@@ -136,7 +136,7 @@ Public Class PruebasBusqueda
     End Sub
 
     <Fact>
-    Public Sub J8_LosAyudantesDelClienteLlevanSusDatos()
+    Public Sub LosAyudantesDelClienteLlevanSusDatos()
         Dim l_nav As New Navegador(m_sitio)
         l_nav.Abrir("/forms/gen/buscar.aspx")
         Assert.Equal({"3=FAC", "1=OTC", "2=OTP"}, Opciones(l_nav, "bus_prefijo_drp_aux"))
@@ -163,7 +163,7 @@ Public Class PruebasBusqueda
     End Sub
 
     <Fact>
-    Public Sub J8_ElEnlaceOcultoSeleccionaElRegistroNuevoYElPopupGuardaSuLugar()
+    Public Sub ElEnlaceOcultoSeleccionaElRegistroNuevoYElPopupGuardaSuLugar()
         m_sitio.Consultar("insert or ignore into gen_zona (id, zona, id_zona, nivel) values (20, 'Caldas', 1, 2)")
         Dim l_nav As New Navegador(m_sitio)
         l_nav.Abrir("/forms/gen/buscar.aspx")
