@@ -126,14 +126,14 @@ Partial Class controles_general_atributos
 
             If litm_opcion.Selected Then
                 If ldtv_atributosEquipoFiltro.Count = 0 Then
-                    leqa_atributo = New capadatos.samm_datos.equ_equipoAtributo(0, CInt(web.f_int_usuarioActual))
+                    leqa_atributo = New capadatos.samm_datos.equ_equipoAtributo(0, web.f_int_usuarioActual)
                     leqa_atributo.a_int_id_atributo = p_int_idAtributo
                     leqa_atributo.a_int_id_equipo = Me.a_int_idRegistro
                     leqa_atributo.a_int_id_opcionAtributo = CInt(litm_opcion.Value)
                     leqa_atributo.a_str_equipoAtributo = p_txt_observaciones.Text
                     lbl_mensaje.Text &= leqa_atributo.f_strInsertar(web.f_str_licencia(True), samm_web.web.f_str_empresaActual("equ_equipo"), Nothing)
                 Else
-                    leqa_atributo = New capadatos.samm_datos.equ_equipoAtributo(CInt(ldtv_atributosEquipoFiltro.Item(0)("id")), CInt(web.f_int_usuarioActual))
+                    leqa_atributo = New capadatos.samm_datos.equ_equipoAtributo(CInt(ldtv_atributosEquipoFiltro.Item(0)("id")), web.f_int_usuarioActual)
                     leqa_atributo.a_str_equipoAtributo = p_txt_observaciones.Text
                     lbl_mensaje.Text &= leqa_atributo.f_strActualizar(Nothing)
                 End If
@@ -144,7 +144,7 @@ Partial Class controles_general_atributos
             End If
         Next
         For Each lint_idEliminar As Integer In larr_idsEliminar
-            leqa_atributo = New capadatos.samm_datos.equ_equipoAtributo(lint_idEliminar, CInt(web.f_int_usuarioActual))
+            leqa_atributo = New capadatos.samm_datos.equ_equipoAtributo(lint_idEliminar, web.f_int_usuarioActual)
             leqa_atributo.a_bol_active = False
             lbl_mensaje.Text &= leqa_atributo.f_strActivar(Nothing)
         Next
@@ -160,7 +160,7 @@ Partial Class controles_general_atributos
 
             If litm_opcion.Selected Then
                 If ldtv_atributosEquipoFiltro.Count = 0 Then
-                    leqa_atributo = New capadatos.samm_datos.equ_equipoAtributo(0, CInt(web.f_int_usuarioActual))
+                    leqa_atributo = New capadatos.samm_datos.equ_equipoAtributo(0, web.f_int_usuarioActual)
                     leqa_atributo.a_int_id_atributo = p_int_idAtributo
                     leqa_atributo.a_int_id_equipo = Me.a_int_idRegistro
                     leqa_atributo.a_int_id_opcionAtributo = CInt(litm_opcion.Value)
@@ -168,7 +168,7 @@ Partial Class controles_general_atributos
                     lbl_mensaje.Text &= leqa_atributo.f_strInsertar(web.f_str_licencia(True), samm_web.web.f_str_empresaActual("equ_equipo"), Nothing)
                 Else
                     Dim ldtt_equAtributo As Data.DataTable = capadatos.samm_datos.equ_equipoAtributo.f_dttequ_equipoAtributos("id_equipo= " & Me.a_int_idRegistro & " AND active = 1 and id_atributo=" & p_int_idAtributo & " and id_opcionAtributo=" & CInt(litm_opcion.Value) & "", "id_opcionAtributo", "id, equipoAtributo", web.f_str_empresaActual("equ_equipo"))
-                    leqa_atributo = New capadatos.samm_datos.equ_equipoAtributo(CInt(ldtt_equAtributo.Rows(0)("id")), CInt(web.f_int_usuarioActual))
+                    leqa_atributo = New capadatos.samm_datos.equ_equipoAtributo(CInt(ldtt_equAtributo.Rows(0)("id")), web.f_int_usuarioActual)
                     leqa_atributo.a_str_equipoAtributo = p_txt_observaciones.Text
                     lbl_mensaje.Text &= leqa_atributo.f_strActualizar(Nothing)
                 End If
@@ -179,7 +179,7 @@ Partial Class controles_general_atributos
             End If
         Next
         For Each lint_idEliminar As Integer In larr_idsEliminar
-            leqa_atributo = New capadatos.samm_datos.equ_equipoAtributo(lint_idEliminar, CInt(web.f_int_usuarioActual))
+            leqa_atributo = New capadatos.samm_datos.equ_equipoAtributo(lint_idEliminar, web.f_int_usuarioActual)
             leqa_atributo.a_bol_active = False
             lbl_mensaje.Text &= leqa_atributo.f_strActivar(Nothing)
         Next
@@ -197,7 +197,7 @@ Partial Class controles_general_atributos
 
             If litm_opcion.Selected Then
                 If ldtv_atributosEquipoFiltro.Count = 0 Then
-                    leqa_atributo = New capadatos.samm_datos.doc_documentoAtributo(0, CInt(web.f_int_usuarioActual))
+                    leqa_atributo = New capadatos.samm_datos.doc_documentoAtributo(0, web.f_int_usuarioActual)
                     leqa_atributo.a_int_id_atributo = p_int_idAtributo
                     leqa_atributo.a_int_id_documento = Me.a_int_idRegistro
                     leqa_atributo.a_int_id_opcionAtributo = CInt(litm_opcion.Value)
@@ -205,7 +205,7 @@ Partial Class controles_general_atributos
                     lbl_mensaje.Text &= leqa_atributo.f_strInsertar(web.f_str_licencia(True), samm_web.web.f_str_empresaActual("[doc_documento.cotizacion]"), Nothing)
                 Else
                     Dim ldtt_opcAtributo As Data.DataTable = capadatos.samm_datos.doc_documentoAtributo.f_dttdoc_documentoAtributos("id_documento= " & Me.a_int_idRegistro & " AND active = 1 and id_atributo=" & p_int_idAtributo & " and id_opcionAtributo=" & CInt(litm_opcion.Value) & "", "id_opcionAtributo", "id, documentoAtributo", web.f_str_empresaActual("equ_equipo"))
-                    leqa_atributo = New capadatos.samm_datos.doc_documentoAtributo(CInt(ldtt_opcAtributo.Rows(0)("id")), CInt(web.f_int_usuarioActual))
+                    leqa_atributo = New capadatos.samm_datos.doc_documentoAtributo(CInt(ldtt_opcAtributo.Rows(0)("id")), web.f_int_usuarioActual)
                     leqa_atributo.a_str_documentoAtributo = p_txt_observaciones.Text
                     lbl_mensaje.Text &= leqa_atributo.f_strActualizar(Nothing)
                 End If
@@ -216,7 +216,7 @@ Partial Class controles_general_atributos
             End If
         Next
         For Each lint_idEliminar As Integer In larr_idsEliminar
-            leqa_atributo = New capadatos.samm_datos.doc_documentoAtributo(lint_idEliminar, CInt(web.f_int_usuarioActual))
+            leqa_atributo = New capadatos.samm_datos.doc_documentoAtributo(lint_idEliminar, web.f_int_usuarioActual)
             leqa_atributo.a_bol_active = False
             lbl_mensaje.Text &= leqa_atributo.f_strActivar(Nothing)
         Next
@@ -466,7 +466,7 @@ Partial Class controles_general_atributos
                     lfec_fechaDef.Visible = lb_mostrarCargar
                     If ls_valorDefecto <> "" And ls_valorDefecto <> "-1" Then
                         'Cargar el valor por defecto
-                        DirectCast(lfec_fechaDef, samm_controles.fechaAvanzada).FechaSeleccionada = cargarFecha(ls_valorDefecto)
+                        lfec_fechaDef.FechaSeleccionada = cargarFecha(ls_valorDefecto)
                     End If
                     'Colocar el valor por defecto
                     lbt_botonEstablecer.OnClientClick = "var i  = 0; $('#" & lfec_fechaDef.ClientID & "_dv_fecha input[type=text]').each(function(){ var dato = $('#" & lfec_fechaTrae.ClientID & "_dv_fecha input[type=text]')[i]['id'];  var valor = $('#" & lfec_fechaDef.ClientID & "_dv_fecha input[type=text]')[i]['value'];  $('#'+dato+'').val(valor); " & _
@@ -593,7 +593,7 @@ Partial Class controles_general_atributos
                     lchb_valores.Visible = False
                     ltxt_numeroLista.Visible = False
                     lfec_fecha.Visible = True
-                    DateTime.TryParse(ls_valor, DirectCast(lfec_fecha, samm_controles.fechaAvanzada).FechaSeleccionada)
+                    DateTime.TryParse(ls_valor, lfec_fecha.FechaSeleccionada)
                     ltxt_descListaMulti.Visible = False
                 Case enum_atributo_idTipo.listas, enum_atributo_idTipo.extensionLista, enum_atributo_idTipo.consecutivo
                     ltxl_textoLista.Visible = False
@@ -729,7 +729,7 @@ Partial Class controles_general_atributos
         Select Case CInt(llbl_tipoDato.Text)
             Case enum_atributo_idTipo.fecha
                 Dim l_fec_fecha As controles_general_fechaAvanzada = CType(p_fila.FindControl("fecValor"), controles_general_fechaAvanzada)
-                leqa_datoActual.a_str_equipoAtributo = CType(l_fec_fecha, samm_controles.fechaAvanzada).FechaSeleccionada
+                leqa_datoActual.a_str_equipoAtributo = l_fec_fecha.FechaSeleccionada
                 If leqa_datoActual.a_str_equipoAtributo = "00:00" Then
                     leqa_datoActual.a_str_equipoAtributo = New DateTime(1900, 1, 1)
                 End If
@@ -767,13 +767,13 @@ Partial Class controles_general_atributos
                 leqa_datoActual.a_str_equipoAtributo = ""
         End Select
 
-        If leqa_datoActual.a_int_id = 0 And 5 <> CInt(llbl_tipoDato.Text) Then
+        If leqa_datoActual.a_int_id = 0 And enum_atributo_idTipo.listaMultiple <> CInt(llbl_tipoDato.Text) Then
             If leqa_datoActual.a_str_equipoAtributo <> "" Or leqa_datoActual.a_int_id_opcionAtributo > 0 Then
                 ls_consulta = leqa_datoActual.f_strInsertar(web.f_str_licencia(True), samm_web.web.f_str_empresaActual("equ_equipoAtributo"), Nothing)
 
             End If
         Else
-            If ls_valorViejo <> leqa_datoActual.a_str_equipoAtributo & "|" & leqa_datoActual.a_int_id_opcionAtributo And 5 <> CInt(llbl_tipoDato.Text) Then
+            If ls_valorViejo <> leqa_datoActual.a_str_equipoAtributo & "|" & leqa_datoActual.a_int_id_opcionAtributo And enum_atributo_idTipo.listaMultiple <> CInt(llbl_tipoDato.Text) Then
                 ls_consulta = leqa_datoActual.f_strActualizar(Nothing)
             End If
         End If
@@ -798,9 +798,9 @@ Partial Class controles_general_atributos
         If llbl_idAtributo.Text <> "" Then
             Dim ldtt_datos As DataTable = capadatos.samm_datos.doc_documentoAtributo.f_dttdoc_documentoAtributos("id_documento = " & a_int_idRegistro & " and id_atributo = " & CInt(llbl_idAtributo.Text), "", "id", "")
             If ldtt_datos.Rows.Count > 0 Then
-                leqa_datoActual = New capadatos.samm_datos.doc_documentoAtributo(CInt(ldtt_datos.Rows(0).Item("id")), CInt(web.f_int_usuarioActual))
+                leqa_datoActual = New capadatos.samm_datos.doc_documentoAtributo(CInt(ldtt_datos.Rows(0).Item("id")), web.f_int_usuarioActual)
             Else
-                leqa_datoActual = New capadatos.samm_datos.doc_documentoAtributo(CInt(web.f_int_usuarioActual))
+                leqa_datoActual = New capadatos.samm_datos.doc_documentoAtributo(web.f_int_usuarioActual)
             End If
             leqa_datoActual.a_int_id_atributo = CInt(llbl_idAtributo.Text)
             leqa_datoActual.a_int_id_documento = Me.a_int_idRegistro

@@ -68,7 +68,7 @@ End Class
 Public Class Equipo
     ''' <summary>The sections and, under each, the attributes with the values of the equipment or document; titulo is the caption, and a multiple list has its ticked options (joined by GROUP_CONCAT) in valor and its description in atributo.</summary>
     Friend Shared Function f_dtt_atributos(ByVal p_str_valores As String, ByVal p_str_llave As String, ByVal p_str_condicion As String, ByVal p_int_id As Integer, ByVal p_str_empresa As String) As DataTable
-        Return registro.f_dtt_ejecutar("SELECT v.id, a.id AS id_atributo, a.atributo AS titulo, CASE WHEN a.id_tipoAtributo = 5 THEN IFNULL(v.valor, '') ELSE a.atributo END AS atributo, a.obligatorio, CASE WHEN a.id_tipoAtributo = 5 THEN IFNULL(v.opciones, '') ELSE IFNULL(v.valor, '') END AS valor, a.valorDefecto, a.unidad, v.id_opcionAtributo AS id_opcionatributo, a.id_seccionAtributo AS cat_atributo_id_seccionAtributo, a.id_tipoAtributo AS cat_atributo_id_tipoAtributo, s.orden AS o1, a.orden AS o2 " &
+        Return registro.f_dtt_ejecutar("SELECT v.id, a.id AS id_atributo, a.atributo AS titulo, CASE WHEN a.id_tipoAtributo = " & enum_atributo_idTipo.listaMultiple & " THEN IFNULL(v.valor, '') ELSE a.atributo END AS atributo, a.obligatorio, CASE WHEN a.id_tipoAtributo = " & enum_atributo_idTipo.listaMultiple & " THEN IFNULL(v.opciones, '') ELSE IFNULL(v.valor, '') END AS valor, a.valorDefecto, a.unidad, v.id_opcionAtributo AS id_opcionatributo, a.id_seccionAtributo AS cat_atributo_id_seccionAtributo, a.id_tipoAtributo AS cat_atributo_id_tipoAtributo, s.orden AS o1, a.orden AS o2 " &
             "FROM cat_atributo a JOIN cat_seccionAtributo s ON s.id = a.id_seccionAtributo LEFT JOIN (SELECT id_atributo, MAX(id) AS id, MAX(" & p_str_valores.Substring(4) & ") AS valor, MAX(id_opcionAtributo) AS id_opcionAtributo, GROUP_CONCAT(id_opcionAtributo, '||') AS opciones " &
             "FROM " & p_str_valores & " WHERE active = 1 AND " & p_str_llave & " = @p0 GROUP BY id_atributo) v ON v.id_atributo = a.id WHERE a.active = 1 AND a.eid = @p1 AND " & p_str_condicion & " UNION ALL " &
             "SELECT NULL, 0, s.seccionAtributo, s.seccionAtributo, 0, '', NULL, '', NULL, NULL, NULL, s.orden, -1 FROM cat_seccionAtributo s WHERE s.id IN (SELECT a.id_seccionAtributo FROM cat_atributo a WHERE a.active = 1 AND a.eid = @p1 AND " & p_str_condicion & ") ORDER BY 12, 13", p_int_id, p_str_empresa)
@@ -197,7 +197,7 @@ Public Class Usuario : Implements IUsuario
     ''' <summary>The filter of the branches that a client may see: those of his own client (third party).</summary>
     Public Function f_str_filtroSucursal(ByVal p_str_campo As String, ByVal p_bol_esCliente As Boolean, ByVal p_int_usuario As Integer, ByVal p_str_empresa As String, ByVal p_int_cliente As Integer) As String Implements IUsuario.f_str_filtroSucursal
         If Not p_bol_esCliente Then Return ""
-        Return "[" & p_str_campo & "] in (select id from view_ter_sucursal where id_tercero = " & CInt(p_int_cliente) & If(p_str_empresa = "", "", " and eid = '" & p_str_empresa.Replace("'", "''") & "'") & ")"
+        Return "[" & p_str_campo & "] in (select id from view_ter_sucursal where id_tercero = " & p_int_cliente & If(p_str_empresa = "", "", " and eid = '" & p_str_empresa.Replace("'", "''") & "'") & ")"
     End Function
 End Class
 End Namespace
