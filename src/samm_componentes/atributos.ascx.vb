@@ -239,7 +239,7 @@ Partial Class controles_general_atributos
         Dim b_tiene_url As Boolean = False
         Dim s_expresion_nueva As String = ""
         Dim mtch As Match
-        Dim regexFecha As Regex
+        Dim regexURL As Regex
         'obtener expresion regular desde tabla de configuarcion
         Dim s_expresionComp As DataTable = f_obtenerExpresion()
         For Each row As DataRow In s_expresionComp.Rows
@@ -255,8 +255,8 @@ Partial Class controles_general_atributos
         Next
         s_URL = s_URL.Trim(" ")
         'inicializar la función de validación con la expresión regular
-        regexFecha = New Regex(s_expresion_nueva, RegexOptions.IgnoreCase)
-        mtch = regexFecha.Match(s_URL.ToLower)
+        regexURL = New Regex(s_expresion_nueva, RegexOptions.IgnoreCase)
+        mtch = regexURL.Match(s_URL.ToLower)
 
         If mtch.Captures.Count > 0 Then
             b_tiene_url = True
@@ -298,14 +298,12 @@ Partial Class controles_general_atributos
         Dim lfec_fechaTrae As controles_general_fechaAvanzada
         Dim lhyp_url As HyperLink
         Dim ls_urlValidada As String = ""
-        Dim lbl_unidad As Label
         Dim ltxl_lista As TextBox
         Dim ltxt_texto As TextBox
         Dim ltxl_textoDef As TextBox
         Dim ltxt_textoDef As TextBox
         Dim ltxt_numeroDef As TextBox
         Dim ltxt_numero As TextBox
-        Dim ltxt_numeroListaDef As TextBox
         Dim lb_mostrarCargar As Boolean
         Dim li_valDef As Integer = IIf(p_dtr_fila.DataItem("id_opcionatributo").GetType.ToString.ToLower = "system.dbnull", 0, p_dtr_fila.DataItem("id_opcionatributo"))
 
@@ -317,7 +315,6 @@ Partial Class controles_general_atributos
         lchb_valoresDefecto = CType(p_dtr_fila.FindControl("chb_ValoresDef"), CheckBoxList)
         lchb_trae = CType(p_dtr_fila.FindControl("chbValores"), CheckBoxList)
         ltxt_numeroDef = CType(p_dtr_fila.FindControl("txt_ValorNumericoDef"), TextBox)
-        ltxt_numeroListaDef = CType(p_dtr_fila.FindControl("txtDescListDef"), TextBox)
         lfec_fechaDef = CType(p_dtr_fila.FindControl("fec_valorDef"), controles_general_fechaAvanzada)
         lfec_fechaTrae = CType(p_dtr_fila.FindControl("fecvalor"), controles_general_fechaAvanzada)
         'Elementos del atributo que almacena el nuevo valor
@@ -327,7 +324,6 @@ Partial Class controles_general_atributos
         ltxt_texto = CType(p_dtr_fila.FindControl("txtValor"), TextBox)
         ltxt_numero = CType(p_dtr_fila.FindControl("txtValorNumerico"), TextBox)
         lbt_botonCargarTodo = CType(p_dtr_fila.FindControl("bti_cargarTodo"), controles.BotonImagen)
-        lbl_unidad = CType(p_dtr_fila.FindControl("lbl_unidad"), Label)
 
         'verifica si la fila tiene asignado un id
         lb_mostrarCargar = True
@@ -785,7 +781,6 @@ Partial Class controles_general_atributos
         Dim ddl_valor As DropDownList = p_fila.FindControl("drpValor")
         Dim chb_valor As CheckBoxList = p_fila.FindControl("chbValores")
         Dim ltxt_valorNumerico As TextBox = p_fila.FindControl("txtValorNumerico")
-        Dim ltdt_Seccion As System.Web.UI.HtmlControls.HtmlTableCell = p_fila.FindControl("tdSeccion")
         Dim llbl_idAtributo As Label = p_fila.FindControl("lblIdAtributo")
         Dim ltxl_textoMulti As TextBox = p_fila.FindControl("txlValor")
         Dim fec_fecha As controles_general_fechaAvanzada = p_fila.FindControl("fecValor")

@@ -7,7 +7,7 @@ Namespace samm_controles
 Public Class controles_busquedaAvanzada : Inherits busquedaAvanzada
     Dim m_rsm_recursos As System.Resources.ResourceManager
     Dim m_str_focoPopup As String = ""
-    Dim m_bol_esEsquipoVisitaContrato As Boolean = False
+    Dim m_bol_esEquipoVisitaContrato As Boolean = False
     ''' <summary>
     ''' 1-based index of the search grid row currently holding the text.
     ''' </summary>
@@ -497,7 +497,7 @@ Public Class controles_busquedaAvanzada : Inherits busquedaAvanzada
         Dim l_str_camposMostrar As String
 
         l_str_filtros = f_str_evaluaFiltros("")
-        m_bol_esEsquipoVisitaContrato = f_str_verificarFiltroContratoVisita(l_str_filtros)
+        m_bol_esEquipoVisitaContrato = f_str_verificarFiltroContratoVisita(l_str_filtros)
         l_int_numRegistros = samm_web.web.f_int_numRegistros(Me.a_str_tabla, l_str_filtros)
 
         ' More than the configured maximum switches to popup search. Exactly the maximum or fewer
@@ -593,7 +593,7 @@ Public Class controles_busquedaAvanzada : Inherits busquedaAvanzada
 
         l_str_filtros = f_str_evaluaFiltros("")
 
-        m_bol_esEsquipoVisitaContrato = f_str_verificarFiltroContratoVisita(l_str_filtros)
+        m_bol_esEquipoVisitaContrato = f_str_verificarFiltroContratoVisita(l_str_filtros)
 
         If Me.a_str_camposDrop <> "" Then
             Dim l_dtv_dataView As DataView
@@ -640,7 +640,7 @@ Public Class controles_busquedaAvanzada : Inherits busquedaAvanzada
         Dim l_str_filtros As String
 
         l_str_filtros = f_str_evaluaFiltros("")
-        m_bol_esEsquipoVisitaContrato = f_str_verificarFiltroContratoVisita(l_str_filtros)
+        m_bol_esEquipoVisitaContrato = f_str_verificarFiltroContratoVisita(l_str_filtros)
 
         l_dtv_final = New DataView(Aplicacion.f_dtt_datosXtabla(Me.a_str_tabla, l_str_filtros, _
                                                                     "id,[" & f_str_campoBusqueda() & _
@@ -867,11 +867,6 @@ Public Class controles_busquedaAvanzada : Inherits busquedaAvanzada
     End Sub
 
     Private Sub s_enlazarFechasAuxiliares()
-        Dim l_dtt_configuracoes As DataTable
-        l_dtt_configuracoes = capadatos.samm_datos.gen_config.f_dttgen_configes("config in('" & _
-                                        enu_config.tiempoMinutosEsGeneradoEnSLA.ToString() & "','" & _
-                                        enu_config.tipoTiempoPredefinido.ToString() & "')", "", "", samm_web.web.f_str_empresaActual)
-
         ' The limit-time client ID acts as the trigger. The setters for the current date and time
         ' and for the limit date must run before a_str_clientIDTxtHoraLimite or
         ' a_int_idEquipoPrioridad, because those two call this method.
@@ -1504,7 +1499,7 @@ Public Class controles_busquedaAvanzada : Inherits busquedaAvanzada
             If Not Me.a_bol_muchosRegistros Then
                 l_tbl_noRecursiva = New DataTable
                 l_tbl_noRecursiva = p_dtt.Copy
-                If Not Me.m_bol_esEsquipoVisitaContrato Then
+                If Not Me.m_bol_esEquipoVisitaContrato Then
                     l_tbl_noRecursiva.Rows.Clear()
 
                     ' gen_zona starts from the rows at the default level and expands each distinct
@@ -1807,11 +1802,11 @@ Public Class controles_busquedaAvanzada : Inherits busquedaAvanzada
     Private Sub s_ocultarInnecesarios()
         If Not trv.SelectedNode Is Nothing Then
             trv.CollapseAll()
-            Dim l_bodoboto As String
-            l_bodoboto = trv.SelectedNode.ValuePath
+            Dim l_str_rutaValores As String
+            l_str_rutaValores = trv.SelectedNode.ValuePath
             Dim l_str_Valor As String = ""
 
-            For Each j As String In l_bodoboto.Split("/")
+            For Each j As String In l_str_rutaValores.Split("/")
                 If l_str_Valor = "" Then
                     l_str_Valor &= j
                 Else
@@ -1831,11 +1826,11 @@ Public Class controles_busquedaAvanzada : Inherits busquedaAvanzada
     ''' </summary>
     Public Function f_str_pathNodoSeleccionado() As String
         If Me.trv.SelectedNode IsNot Nothing Then
-            Dim l_str_bodoboto As String
-            l_str_bodoboto = Me.trv.SelectedNode.ValuePath
+            Dim l_str_rutaValores As String
+            l_str_rutaValores = Me.trv.SelectedNode.ValuePath
             Dim l_str_Valor As String = ""
             Dim l_str_Path As String = ""
-            For Each j As String In l_str_bodoboto.Split("/")
+            For Each j As String In l_str_rutaValores.Split("/")
                 If l_str_Valor = "" Then
                     l_str_Valor &= j
                 Else

@@ -394,7 +394,6 @@ Partial Class controles_general_busquedaAvanzadaMultiple
         If a_str_tabla = "ter_sucursal" Then
             Dim lc_bool_esCliente As Boolean = samm_web.web.f_bln_esCliente()
             If lc_bool_esCliente Then
-                Dim lc_str_filtro = a_str_filtros
                 If a_str_filtros = "" Then
                     Dim lc_str_empresa As String = IIf(Aplicacion.f_bol_tablaMultiempresa("ter_sucursal"), samm_web.web.f_str_empresaActual, "")
                     Dim lc_str_campo As String = "id"
@@ -696,7 +695,7 @@ Partial Class controles_general_busquedaAvanzadaMultiple
     ''' a comma list with no trailing comma.
     ''' </summary>
     Private Sub s_retornarValorSeleccionado()
-        Dim m_bol_algo As Boolean
+        Dim m_bol_hayAnterior As Boolean
         Dim m_arr_seleccionados As New ArrayList
         If ValorSeleccionado IsNot Nothing Then
             If ValorSeleccionado <> "" Then
@@ -710,22 +709,22 @@ Partial Class controles_general_busquedaAvanzadaMultiple
             End If
         End If
 
-        m_bol_algo = False
+        m_bol_hayAnterior = False
         Dim m_str_seleccionado As String = ""
         txt_busqueda.Text = ""
         Dim dv As New DataView(Aplicacion.f_dtt_datosXtabla(a_str_tabla, f_str_obtenerFiltro(grd_buscar), "id," & "[" & f_str_campoBusqueda() & "]", samm_web.web.f_str_empresaActual), "", "", DataViewRowState.CurrentRows)
         For Each m_dtrw As GridViewRow In grd_busquedaMultiple.Rows
-            Dim m_linka As CheckBox = CType(m_dtrw.FindControl("chb_seleccionar"), CheckBox)
-            If m_linka.Checked Then
+            Dim m_chb_seleccionar As CheckBox = CType(m_dtrw.FindControl("chb_seleccionar"), CheckBox)
+            If m_chb_seleccionar.Checked Then
                 Dim m_int_cantidadRepeticiones As Integer = 0
                 Dim m_int_repeticion As Integer = Miscelanea.f_int_repeticiones(CType(grd_busquedaMultiple.Rows(m_dtrw.RowIndex).FindControl("lbl_id"), Label).Text, New ArrayList(m_str_seleccionado.Split(",")))
                 ' A checked id is appended only if it is not yet in the list being built.
                 If m_int_cantidadRepeticiones = m_int_repeticion Then
 
-                    If m_bol_algo Then
+                    If m_bol_hayAnterior Then
                         m_str_seleccionado &= ","
                         txt_busqueda.Text &= "|"
-                        m_bol_algo = True
+                        m_bol_hayAnterior = True
                     End If
 
                     m_str_seleccionado &= CType(grd_busquedaMultiple.Rows(m_dtrw.RowIndex).FindControl("lbl_id"), Label).Text
@@ -736,11 +735,9 @@ Partial Class controles_general_busquedaAvanzadaMultiple
                 End If
                 ' After the first checked row, later rows are preceded by a comma in the ids and
                 ' by "|" in the text.
-                m_bol_algo = True
+                m_bol_hayAnterior = True
             End If
         Next
-        Dim m_str_id8 As String = ""
-        Dim m_bol_nuevo As Boolean = True
 
         For Each m_str_id1 As String In m_str_seleccionado.Split(",")
             If m_str_id1 <> "" Then
@@ -817,7 +814,7 @@ Partial Class controles_general_busquedaAvanzadaMultiple
     ''' only adds ids.
     ''' </summary>
     Private Sub s_tomarSeleccionadorActuales()
-        Dim m_chi As CheckBox = Nothing
+        Dim m_chb_seleccionar As CheckBox = Nothing
         Dim m_lbl As Label = Nothing
         Dim m_arr_seleccionados As New ArrayList
         Dim m_str_seleccionado As String = ""
@@ -836,9 +833,9 @@ Partial Class controles_general_busquedaAvanzadaMultiple
 
         For Each m_dtrw As GridViewRow In grd_busquedaMultiple.Rows
 
-            m_chi = CType(m_dtrw.FindControl("chb_seleccionar"), CheckBox)
+            m_chb_seleccionar = CType(m_dtrw.FindControl("chb_seleccionar"), CheckBox)
             m_lbl = CType(m_dtrw.FindControl("lbl_id"), Label)
-            If m_chi.Checked Then
+            If m_chb_seleccionar.Checked Then
                 If m_lbl.Text <> "" Then
                     If Not m_arr_seleccionados.Contains(m_lbl.Text) Then
                         m_arr_seleccionados.Add(m_lbl.Text)
