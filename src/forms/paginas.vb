@@ -88,9 +88,7 @@ Public Class doc_documento_ot : Inherits samm_web.FormularioDocumento
         barra.s_enlazar()
     End Sub
 End Class
-End Namespace
 
-Namespace paginas
 ''' <summary>Example page of the searches: each control's label shows what its Seleccionar delivered.</summary>
 Public Class buscar : Inherits samm_web.FormularioASPX
     Protected WithEvents bus_zona, bus_zonaOpcional, bus_equipo, bus_ubicacion, bus_modelo, bus_prioridad, bus_prefijo, bus_solicitante As samm_controles.controles_busquedaAvanzada

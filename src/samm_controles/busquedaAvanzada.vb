@@ -8,13 +8,13 @@ Namespace samm_controles
 Public MustInherit Class busquedaAvanzada : Inherits UserControl
     Public Event Seleccionar As EventHandler
 
-    Private Function f_obj(ByVal p_str As String, ByVal p_obj_defecto As Object) As Object
-        Return If(ViewState(p_str) Is Nothing, p_obj_defecto, ViewState(p_str))
+    Private Function f_obj_leerViewState(ByVal p_str_clave As String, ByVal p_obj_defecto As Object) As Object
+        Return If(ViewState(p_str_clave) Is Nothing, p_obj_defecto, ViewState(p_str_clave))
     End Function
 
     Public Property a_str_tabla As String
         Get
-            Return f_obj("a_str_tabla", "")
+            Return f_obj_leerViewState("a_str_tabla", "")
         End Get
         Set(ByVal value As String)
             ViewState("a_str_tabla") = value
@@ -31,7 +31,7 @@ Public MustInherit Class busquedaAvanzada : Inherits UserControl
     End Property
     Public Property a_str_filtros As String
         Get
-            Return f_obj("a_str_filtros", "")
+            Return f_obj_leerViewState("a_str_filtros", "")
         End Get
         Set(ByVal value As String)
             ViewState("a_str_filtros") = value
@@ -39,7 +39,7 @@ Public MustInherit Class busquedaAvanzada : Inherits UserControl
     End Property
     Public Property a_str_filtroTemporal As String
         Get
-            Return f_obj("a_str_filtroTemporal", "")
+            Return f_obj_leerViewState("a_str_filtroTemporal", "")
         End Get
         Set(ByVal value As String)
             ViewState("a_str_filtroTemporal") = value
@@ -47,7 +47,7 @@ Public MustInherit Class busquedaAvanzada : Inherits UserControl
     End Property
     Public Property a_str_camposGrilla As String
         Get
-            Return f_obj("a_str_camposGrilla", "")
+            Return f_obj_leerViewState("a_str_camposGrilla", "")
         End Get
         Set(ByVal value As String)
             ViewState("a_str_camposGrilla") = value
@@ -55,7 +55,7 @@ Public MustInherit Class busquedaAvanzada : Inherits UserControl
     End Property
     Public Property a_str_grupoValidacion As String
         Get
-            Return f_obj("a_str_grupoValidacion", "")
+            Return f_obj_leerViewState("a_str_grupoValidacion", "")
         End Get
         Set(ByVal value As String)
             ViewState("a_str_grupoValidacion") = value
@@ -63,7 +63,7 @@ Public MustInherit Class busquedaAvanzada : Inherits UserControl
     End Property
     Public Property a_int_nivelXDefecto As Integer
         Get
-            Return f_obj("a_int_nivelXDefecto", 0)
+            Return f_obj_leerViewState("a_int_nivelXDefecto", 0)
         End Get
         Set(ByVal value As Integer)
             ViewState("a_int_nivelXDefecto") = value
@@ -71,7 +71,7 @@ Public MustInherit Class busquedaAvanzada : Inherits UserControl
     End Property
     Public Property CssClass As String
         Get
-            Return f_obj("CssClass", "")
+            Return f_obj_leerViewState("CssClass", "")
         End Get
         Set(ByVal value As String)
             ViewState("CssClass") = value
@@ -79,7 +79,7 @@ Public MustInherit Class busquedaAvanzada : Inherits UserControl
     End Property
     Public Overridable Property a_bln_obligatorio As Boolean
         Get
-            Return f_obj("a_bln_obligatorio", False)
+            Return f_obj_leerViewState("a_bln_obligatorio", False)
         End Get
         Set(ByVal value As Boolean)
             ViewState("a_bln_obligatorio") = value
@@ -87,7 +87,7 @@ Public MustInherit Class busquedaAvanzada : Inherits UserControl
     End Property
     Public Overridable Property ValorSeleccionado As Integer
         Get
-            Return f_obj("ValorSeleccionado", -1)
+            Return f_obj_leerViewState("ValorSeleccionado", -1)
         End Get
         Set(ByVal value As Integer)
             ViewState("ValorSeleccionado") = value
@@ -95,7 +95,7 @@ Public MustInherit Class busquedaAvanzada : Inherits UserControl
     End Property
     Public Overridable Property a_bol_postBack As Boolean
         Get
-            Return f_obj("a_bol_postBack", False)
+            Return f_obj_leerViewState("a_bol_postBack", False)
         End Get
         Set(ByVal value As Boolean)
             ViewState("a_bol_postBack") = value
@@ -324,9 +324,9 @@ Public Class controles_doc_doc_estados : Inherits UserControl
     End Property
 
     Public Sub s_enlazarEstados()
-        Dim l_doc As New capadatos.samm_datos.doc_documento(a_int_idDocumento, -1)
+        Dim l_doc As New doc_documento(a_int_idDocumento, -1)
         Dim l_lst As New List(Of String)
-        For Each l_dtr As DataRow In capadatos.samm_datos.registro.f_dtt_ejecutar("SELECT e.id, e.estadoTipoDocumento FROM doc_estadoTipoDocumento e JOIN doc_subtipoDocumento s ON s.id_tipoDocumento = e.id_tipoDocumento WHERE s.id = @p0 AND e.active = 1 ORDER BY e.orden", l_doc.a_int_id_subtipoDocumento).Rows
+        For Each l_dtr As DataRow In registro.f_dtt_ejecutar("SELECT e.id, e.estadoTipoDocumento FROM doc_estadoTipoDocumento e JOIN doc_subtipoDocumento s ON s.id_tipoDocumento = e.id_tipoDocumento WHERE s.id = @p0 AND e.active = 1 ORDER BY e.orden", l_doc.a_int_id_subtipoDocumento).Rows
             l_lst.Add("<span class=""" & If(l_dtr("id") = l_doc.a_int_id_estadoTipoDocumento, "estadoActual", "estado") & """>" & System.Web.HttpUtility.HtmlEncode(l_dtr("estadoTipoDocumento")) & "</span>")
         Next
         lit_estados.Text = String.Join(" &gt; ", l_lst)
